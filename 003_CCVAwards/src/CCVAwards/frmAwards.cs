@@ -1,0 +1,124 @@
+using System;
+using System.ComponentModel;
+using System.Drawing;
+using System.Windows.Forms;
+using Invelos.DVDProfilerPlugin;
+using CCViewerUI;
+using CCViewerDb;
+
+namespace CCVAwards
+{
+    public partial class frmAwards : Form
+    {
+        public IDVDProfilerPluginHostWindow HostWindow;
+
+        private clsCCVDB mCCVDB;
+        /// <summary>
+        /// Write-only. Also passes the database to mTools, which builds the tree, so both use the
+        /// same instance.
+        /// </summary>
+        public clsCCVDB CCVDB
+        {
+            set 
+            { 
+                mCCVDB = value;
+                mTools.CCVDB = value;
+            }
+        }
+
+        clsCCVTools mTools = new clsCCVTools();
+
+        public frmAwards()
+        {
+            InitializeComponent();
+        }
+
+        private void cbClose_Click(object sender, EventArgs e)
+        {
+            HostWindow.CloseWindow();
+        }
+
+        public void DisplayAwards(clsCCVAwards Awards, clsCCVTools.AwardMode Mode)
+        {
+            mTools.DisplayAwards(Awards, Mode, ref treeAwards);
+            
+        }
+
+        private void treeAwards_NodeMouseClick(object sender, TreeNodeMouseClickEventArgs e)
+        {
+            if (e.Node.Tag == null) return;
+
+            string nodeInfo = e.Node.Tag.ToString();
+            string category = e.Node.Text;
+
+            if (nodeInfo == null || nodeInfo == "") return;
+            
+            char[] Delimiters = new char[1] {'|'};
+            // Tags read "Kind|value", e.g. "Movie|12". Only Movie uses the part after the bar, and
+            // it must parse as an int.
+            string[] nodeContent = nodeInfo.Split(Delimiters);
+
+            switch (nodeContent[0])
+            {
+                case "Nominee":
+                    {
+                        string nomineeName = category;
+                        if (nomineeName.IndexOf("(") != -1)
+                        {
+                            // Cuts at the first "(" and drops the two characters before it, so
+                            // "Name  (3)" becomes "Name".
+                            nomineeName = nomineeName.Substring(0, nomineeName.IndexOf("(") - 2);
+                        }
+                        DisplayAwards(mCCVDB.FindAwardsForPerson(nomineeName, 0), clsCCVTools.AwardMode.Nominee);
+                        break;
+                    }
+                case "Movie":
+                    DisplayAwards(mCCVDB.GetMovieAwards(category, int.Parse(nodeContent[1])), clsCCVTools.AwardMode.Movie);
+                    break;
+                case "Category":
+                   {
+                        string categoryYear;
+                        string Category;
+                        if (category.LastIndexOf("(") != -1)
+                        {
+                            // "Best Actor (1995)" gives year "1995" and category "Best Actor".
+                            // Without parentheses the year is 0.
+                            categoryYear = category.Substring(category.LastIndexOf("(") + 1, 
+                                category.LastIndexOf(")") - category.LastIndexOf("(") - 1);
+
+                            Category = category.Substring(0, category.LastIndexOf("(") - 1);
+                        }
+                        else
+                        {
+                            categoryYear = "0";
+                            Category = category;
+                        }
+                        // The grandparent's text is the search key, so a Category node must sit at
+                        // least two levels deep.
+                        DisplayAwards(mCCVDB.FindAwardsByYear(e.Node.Parent.Parent.Text,
+                            int.Parse(categoryYear)), clsCCVTools.AwardMode.Year);
+                        // Scrolling to the last node first makes the later EnsureVisible bring the
+                        // match in from below, near the top of the view.
+                        treeAwards.Nodes[treeAwards.Nodes.Count - 1].EnsureVisible();
+                        foreach(TreeNode node in treeAwards.Nodes)
+                        {
+                            // Node text is indented with runs of eight spaces, which are removed
+                            // before comparing.
+                            if (node.Text.Replace("        ", "") == Category)
+                            {
+                                treeAwards.SelectedNode = node;
+                                node.EnsureVisible();
+                                return;
+                            }
+                        }
+                        break;
+                    }
+            }
+        }
+
+        public void SetTreeBackgroundColor(Color BackgroundCol)
+        {
+            treeAwards.BackColor = BackgroundCol;
+        }
+    }
+}
