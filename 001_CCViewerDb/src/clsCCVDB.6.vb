@@ -58,7 +58,7 @@ Partial Public Class clsCCVDB
                     ' The ADOX catalog is created through COM by its class ID to build an empty
                     ' Jet database.
                     Dim ProgID As Guid = New Guid("00000602-0000-0010-8000-00AA006D2EA4")
-                    dbADOXCatalog = CType(Activator.CreateInstance(Type.GetTypeFromCLSID(ProgID)), ADOX.Catalog)
+                    dbADOXCatalog = CType(Activator.CreateInstance(System.Type.GetTypeFromCLSID(ProgID)), ADOX.Catalog)
                     dbADOXCatalog.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath)
                     dbADOXCatalog = Nothing
                 ' A .db3 file needs no step here; the file and its tables are made by

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+﻿Imports System.Data.OleDb
 Imports Microsoft.Win32
 Imports System.Data.SQLite
 Imports System.Data.SqlClient
@@ -328,6 +328,39 @@ Partial Public Class clsCCVDB
             Globals.mDB.RaiseEventErrorMessage("SQL String: {0}" & vbNewLine & "{1}", SQL, ex.Message, "SQL Error")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A command for SQL whose values are given as parameters @p0, @p1, … in the order of Values.
+    ''' </summary>
+    Private Function CreateParameterizedCommand(ByVal SQL As String, ByVal Values() As Object) As IDbCommand
+        Dim cmd As IDbCommand = con.CreateCommand
+        cmd.CommandText = SQL
+        For i As Integer = 0 To Values.Length - 1
+            Dim p As IDbDataParameter = cmd.CreateParameter
+            p.ParameterName = "@p" & i
+            p.Value = Values(i)
+            cmd.Parameters.Add(p)
+        Next
+        Return cmd
+    End Function
+
+    Friend Sub ExecuteSQL(ByVal SQL As String, ByVal ParamArray Values() As Object)
+        Try
+            Using cmd As IDbCommand = CreateParameterizedCommand(SQL, Values)
+                cmd.ExecuteNonQuery()
+            End Using
+        Catch ex As Exception
+            Globals.mDB.RaiseEventErrorMessage("SQL String: {0}" & vbNewLine & "{1}", SQL, ex.Message, "SQL Error")
+        End Try
+    End Sub
+
+    Friend Function OpenRecordSet(ByVal SQL As String, ByVal ParamArray Values() As Object) As DataTable
+        Dim dt As New DataTable
+        Using cmd As IDbCommand = CreateParameterizedCommand(SQL, Values)
+            dt.Load(cmd.ExecuteReader)
+        End Using
+        Return dt
+    End Function
 
     Private Sub CreateCommand(SQL As String)
         Select Case DBType

@@ -201,6 +201,28 @@ Public Class clsCCVEpisode
         End Set
     End Property
 
+    Public Sub New()
+        Me.mRating = New clsCCVRating
+    End Sub
+
+    ''' <summary>
+    ''' Loads the episode when the database holds it; otherwise only EpisodeID is set.
+    ''' </summary>
+    Public Sub New(ByVal EpisodeID As String)
+        Me.New()
+        Me.mEpisodeID = EpisodeID
+        Dim rsEpisode As DataTable = mDB.OpenRecordSet("SELECT * FROM Episodes WHERE EpisodeID = @p0", EpisodeID)
+        If rsEpisode.Rows.Count = 0 Then Exit Sub
+        InitEpisode(rsEpisode.Rows(0))
+        Me.mIsInDB = True
+    End Sub
+
+    Public Sub New(ByRef Episode As DataRow)
+        Me.New()
+        InitEpisode(Episode)
+        Me.mIsInDB = True
+    End Sub
+
     ''' <summary>
     ''' Column 0 of the row is taken as the episode ID, so the query must select the ID first.
     ''' mRating must already hold an instance, because its members are assigned here.

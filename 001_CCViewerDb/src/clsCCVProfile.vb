@@ -546,6 +546,28 @@ Partial Public Class clsCCVProfile
 
 #End Region
 
+    Public Sub New()
+        mRating = New clsCCVRating
+    End Sub
+
+    ''' <summary>
+    ''' Loads the profile when the database holds it; otherwise only ProfileID is set.
+    ''' </summary>
+    Public Sub New(ByVal ProfileID As String)
+        Me.New()
+        mProfileID = ProfileID
+        Dim rsProfile As DataTable = mDB.OpenRecordSet("SELECT * FROM Profiles WHERE ProfileID = @p0", ProfileID)
+        If rsProfile.Rows.Count = 0 Then Exit Sub
+        InitProfile(rsProfile.Rows(0))
+        mIsInDb = True
+    End Sub
+
+    Public Sub New(ByRef Profile As DataRow)
+        Me.New()
+        InitProfile(Profile)
+        mIsInDb = True
+    End Sub
+
     Private Sub InitProfile(ByRef Profile As DataRow)
 
         '-----------------------------------------------------
