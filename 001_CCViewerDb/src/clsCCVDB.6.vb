@@ -20,6 +20,8 @@ Partial Public Class clsCCVDB
         Profiler2 = 2
         TV = 3
         Android = 4
+        SeparateFields = Profiler3
+        DVDPro = Profiler2
     End Enum
 
     Public Delegate Sub EVT_ERROREventHandler(sender As Object, e As ProgressEventArgs)

@@ -160,7 +160,7 @@ Public Class frmEditAwards
         mSaved = True
         CurrentAward = comboAwards.Text
         CurrentYear = Me.comboYear.Text
-        Me.mCCVTools.DisplayAwards(Me.mDB.FindAwardsByYear(comboAwards.Text, CInt(Me.comboYear.Text)), clsCCVTools.AwardMode.IncludeFunction, Me.treeAwards)
+        Me.mCCVTools.DisplayAwards(Me.mDB.FindAwardsByYear(comboAwards.Text, CInt(Me.comboYear.Text)), clsCCVTools.AwardMode.Editor, Me.treeAwards)
         If Me.treeAwards.SelectedNode Is Nothing Then DisableAllButtons() Else UpdateButtons(Me.treeAwards.SelectedNode)
     End Sub
 
