@@ -69,7 +69,7 @@ namespace CCVAwards
                             // "Name  (3)" becomes "Name".
                             nomineeName = nomineeName.Substring(0, nomineeName.IndexOf("(") - 2);
                         }
-                        DisplayAwards(mCCVDB.FindAwardsForPerson(nomineeName, 0), clsCCVTools.AwardMode.Nominee);
+                        DisplayAwards(mCCVDB.FindAwardsForPerson(nomineeName, 0), clsCCVTools.AwardMode.Person);
                         break;
                     }
                 case "Movie":
@@ -96,7 +96,7 @@ namespace CCVAwards
                         // The grandparent's text is the search key, so a Category node must sit at
                         // least two levels deep.
                         DisplayAwards(mCCVDB.FindAwardsByYear(e.Node.Parent.Parent.Text,
-                            int.Parse(categoryYear)), clsCCVTools.AwardMode.Year);
+                            int.Parse(categoryYear)), clsCCVTools.AwardMode.Category);
                         // Scrolling to the last node first makes the later EnsureVisible bring the
                         // match in from below, near the top of the view.
                         treeAwards.Nodes[treeAwards.Nodes.Count - 1].EnsureVisible();

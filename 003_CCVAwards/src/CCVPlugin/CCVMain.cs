@@ -1250,7 +1250,7 @@ namespace CCVPlugin
 						}
 						// Person search results are shown in the awards panel in person mode. A
 						// birth year of 0 is passed because only a name is known here.
-						AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.PersonMode);
+						AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.Person);
 					}
 				}
 			}
@@ -1451,7 +1451,7 @@ namespace CCVPlugin
 				{
 					clsCCVCredit Credit = (clsCCVCredit)lstView.FocusedItem.Tag;
 					clsCCVAwards Awards = mCCVDB.FindAwardsForPerson(Credit.FullName, Credit.BirthYear);
-					AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.PersonMode);
+					AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.Person);
 				}
 				else
 				{
@@ -1460,7 +1460,7 @@ namespace CCVPlugin
 					if (Name != string.Empty)
                     {
 						clsCCVAwards Awards = mCCVDB.FindAwardsForPerson(Name, 0);
-						AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.PersonMode);
+						AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.Person);
 					}
 				}
 			}
@@ -1511,7 +1511,7 @@ namespace CCVPlugin
 				if (Name != string.Empty)
 				{
 					clsCCVAwards Awards = mCCVDB.FindAwardsForPerson(Name, BirthYear);
-					AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.PersonMode);
+					AwardForm.DisplayAwards(Awards, clsCCVTools.AwardMode.Person);
 				}
 			}
 		}
@@ -1534,7 +1534,7 @@ namespace CCVPlugin
 					int MyReleaseDate = SourceDVD.GetProductionYear();
 					if (mCCVDB.IsDBOpen)
 					{
-						AwardForm.DisplayAwards(mCCVDB.GetMovieAwards(MyMovieTitle, MyReleaseDate), clsCCVTools.AwardMode.MovieMode);
+						AwardForm.DisplayAwards(mCCVDB.GetMovieAwards(MyMovieTitle, MyReleaseDate), clsCCVTools.AwardMode.Movie);
 					}
 				}
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelInfos))
