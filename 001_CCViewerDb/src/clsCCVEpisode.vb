@@ -206,11 +206,12 @@ Public Class clsCCVEpisode
     End Sub
 
     ''' <summary>
-    ''' Loads the episode when the database holds it; otherwise only EpisodeID is set.
+    ''' Loads the episode when the open database holds it; otherwise only EpisodeID is set.
     ''' </summary>
     Public Sub New(ByVal EpisodeID As String)
         Me.New()
         Me.mEpisodeID = EpisodeID
+        If Not mDB.IsDBOpen Then Exit Sub
         Dim rsEpisode As DataTable = mDB.OpenRecordSet("SELECT * FROM Episodes WHERE EpisodeID = @p0", EpisodeID)
         If rsEpisode.Rows.Count = 0 Then Exit Sub
         InitEpisode(rsEpisode.Rows(0))

@@ -551,11 +551,12 @@ Partial Public Class clsCCVProfile
     End Sub
 
     ''' <summary>
-    ''' Loads the profile when the database holds it; otherwise only ProfileID is set.
+    ''' Loads the profile when the open database holds it; otherwise only ProfileID is set.
     ''' </summary>
     Public Sub New(ByVal ProfileID As String)
         Me.New()
         mProfileID = ProfileID
+        If Not mDB.IsDBOpen Then Exit Sub
         Dim rsProfile As DataTable = mDB.OpenRecordSet("SELECT * FROM Profiles WHERE ProfileID = @p0", ProfileID)
         If rsProfile.Rows.Count = 0 Then Exit Sub
         InitProfile(rsProfile.Rows(0))

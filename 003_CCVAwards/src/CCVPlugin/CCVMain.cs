@@ -761,8 +761,7 @@ namespace CCVPlugin
 				// Overwrite prompting is turned off, so choosing an existing file goes straight to
 				// CreateDatabase.
 				dlgDatabaseCreate.OverwritePrompt = false;
-				dlgDatabaseCreate.ShowDialog();
-				if (dlgDatabaseCreate.FileName != "")
+				if (dlgDatabaseCreate.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 				{
 					DatabasePath = dlgDatabaseCreate.FileName;
 					mCCVDB.CreateDatabase(DatabasePath);
@@ -1265,6 +1264,7 @@ namespace CCVPlugin
 				{
 					Properties.Settings.Default.AwardsBackgroundColor = colorDialog.Color;
 					Properties.Settings.Default.Save();
+					HandleEvent(700, null);
 				}
             }
 			#endregion
