@@ -11,7 +11,7 @@ namespace CCVPlugin.Tests
 {
     public class DatabaseTests
     {
-        private static TreeView AwardTree() => Session.Panel("Awards").OfType<TreeView>().Single();
+        
 
         [Fact]
         public void CreateDatabaseMakesAllTablesAndCancelMakesNothing()
@@ -46,7 +46,7 @@ namespace CCVPlugin.Tests
             {
                 session.Click("View\\Windows", "Awards");
                 session.Select("111");
-                Assert.Contains("Ann Lee (1960)", Session.Texts(AwardTree().Nodes));
+                Assert.Contains("Ann Lee (1960)", Session.Texts(session.Panel("Awards").OfType<TreeView>().Single().Nodes));
             }
         }
 
@@ -58,19 +58,19 @@ namespace CCVPlugin.Tests
                 session.Click("View\\Windows", "Awards");
                 session.Host.SendEvent(800, null);
                 session.Select("111");
-                Assert.Empty(AwardTree().Nodes);
+                Assert.Empty(session.Panel("Awards").OfType<TreeView>().Single().Nodes);
 
                 session.Host.SendEvent(801, null);
                 session.Select("222");
                 session.Select("111");
-                Assert.NotEmpty(AwardTree().Nodes);
+                Assert.NotEmpty(session.Panel("Awards").OfType<TreeView>().Single().Nodes);
 
                 Session.SetSetting("AwardsBackgroundColor", Color.Red);
                 session.Host.SendEvent(700, null);
-                Assert.Equal(Color.Red, AwardTree().BackColor);
+                Assert.Equal(Color.Red, session.Panel("Awards").OfType<TreeView>().Single().BackColor);
 
                 session.Host.SendEvent(1, null);
-                Assert.DoesNotContain(Application.OpenForms.OfType<HostWindow>(), w => w.Text == "Awards");
+                Assert.DoesNotContain(session.Host.OwnedForms, w => w.Text == "Awards");
             }
         }
 
@@ -90,7 +90,7 @@ namespace CCVPlugin.Tests
 
                 Session.Settings().Reload();
                 Assert.Equal(Color.Green.ToArgb(), ((Color)Session.Setting("AwardsBackgroundColor")).ToArgb());
-                Assert.Equal(Color.Green, AwardTree().BackColor);
+                Assert.Equal(Color.Green, session.Panel("Awards").OfType<TreeView>().Single().BackColor);
             }
         }
     }

@@ -15,6 +15,7 @@ namespace CCVPlugin.Tests
     {
         public readonly string Folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
         public readonly HostForm Host;
+        public readonly CCVMain Plugin = new CCVMain();
 
         public const string Collection = "<Collection>" +
             "<DVD><ID>111</ID><Title>Moon Road</Title><OriginalTitle>Moon Road</OriginalTitle><ProductionYear>2000</ProductionYear>" +
@@ -34,7 +35,7 @@ namespace CCVPlugin.Tests
             if (databasePath != null) SetSetting("DatabasePath", databasePath);
             Host = new HostForm(Path.Combine(Folder, "Collection.xml"));
             Host.Show();
-            Host.LoadPlugin(new CCVMain());
+            Host.LoadPlugin(Plugin);
             Answer(() => Host.SendEvent(200, null), File.Exists((string)Setting("DatabasePath")) ? new Action<Form>[0] : new[] { Press("OK") });
         }
 
@@ -54,8 +55,17 @@ namespace CCVPlugin.Tests
         }
 
         /// <summary>The controls of the panel in the host window of that caption.</summary>
-        public static IEnumerable<Control> Panel(string caption) =>
-            All(Application.OpenForms.OfType<HostWindow>().Single(w => w.Text == caption));
+        public IEnumerable<Control> Panel(string caption) => All(Window(caption));
+
+        public HostWindow Window(string caption) => Host.OwnedForms.OfType<HostWindow>().Single(w => w.Text == caption);
+
+        public static IEnumerable<TreeNode> AllNodes(TreeNode node) =>
+            new[] { node }.Concat(node.Nodes.Cast<TreeNode>().SelectMany(AllNodes));
+
+        /// <summary>Clicks the node as the mouse does: NodeMouseClick with the left button.</summary>
+        public static void ClickNode(TreeView tree, TreeNode node) =>
+            typeof(TreeView).GetMethod("OnNodeMouseClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .Invoke(tree, new object[] { new TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0) });
 
         public static string[] Texts(TreeNodeCollection nodes) =>
             nodes.Cast<TreeNode>().SelectMany(n => new[] { n.Text.Trim() }.Concat(Texts(n.Nodes))).ToArray();

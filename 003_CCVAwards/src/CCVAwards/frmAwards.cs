@@ -65,9 +65,8 @@ namespace CCVAwards
                         string nomineeName = category;
                         if (nomineeName.IndexOf("(") != -1)
                         {
-                            // Cuts at the first "(" and drops the two characters before it, so
-                            // "Name  (3)" becomes "Name".
-                            nomineeName = nomineeName.Substring(0, nomineeName.IndexOf("(") - 2);
+                            // Cuts at the first "(" and trims, so "Name (1950)" becomes "Name".
+                            nomineeName = nomineeName.Substring(0, nomineeName.IndexOf("(")).Trim();
                         }
                         DisplayAwards(mCCVDB.FindAwardsForPerson(nomineeName, 0), clsCCVTools.AwardMode.Person);
                         break;
@@ -93,10 +92,9 @@ namespace CCVAwards
                             categoryYear = "0";
                             Category = category;
                         }
-                        // The grandparent's text is the search key, so a Category node must sit at
-                        // least two levels deep.
-                        DisplayAwards(mCCVDB.FindAwardsByYear(e.Node.Parent.Parent.Text,
-                            int.Parse(categoryYear)), clsCCVTools.AwardMode.Category);
+                        // The tag "Category|award|year|category" names the award and year to show.
+                        DisplayAwards(mCCVDB.FindAwardsByYear(nodeContent[1],
+                            int.Parse(nodeContent[2])), clsCCVTools.AwardMode.Category);
                         // Scrolling to the last node first makes the later EnsureVisible bring the
                         // match in from below, near the top of the view.
                         treeAwards.Nodes[treeAwards.Nodes.Count - 1].EnsureVisible();

@@ -1242,7 +1242,7 @@ namespace CCVPlugin
 					if (frmInput.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 					{
 						clsCCVAwards Awards = mCCVDB.FindAwardsForPerson(frmInput.InputText, 0);
-						if (!DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenSearchPersonAwards))
+						if (!DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelAwards))
 						{
 							DVDProfilerAPI.SetRegisteredMenuItemChecked(MenuTokenPanelAwards, true);
 							HostAwardWin.ShowWindow();
