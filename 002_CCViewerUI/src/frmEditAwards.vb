@@ -453,7 +453,7 @@ Public Class frmEditAwards
         tNode = Me.treeAwards.SelectedNode
         If tNode Is Nothing Then Exit Sub
         If MsgBox(Me.mDB.GetString("Do you really want to remove selected data with all its subentries?"), MsgBoxStyle.OkOnly Or MsgBoxStyle.YesNo, mDB.GetString("Remove Entry")) = MsgBoxResult.Yes Then
-            Me.treeAwards.Nodes.Remove(tNode)
+            tNode.Remove()
             mSaved = False
             ' After removal the tree selects another node, and the buttons are updated to match
             ' it.

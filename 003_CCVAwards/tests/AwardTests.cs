@@ -153,5 +153,40 @@ namespace CCVPlugin.Tests
                 Assert.DoesNotContain("Best Score", data);
             }
         }
+
+        [Fact]
+        public void EditorAddsRemovesAndSavesToTheDatabaseAndToAFile()
+        {
+            string database = Session.AwardDatabase();
+            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+            using (var session = new Session(database))
+            {
+                session.Click("Tools\\CCVPlugin\\Awards", "Edit...");
+                Form editor = Application.OpenForms.OfType<CCViewerUI.frmEditAwards>().Single();
+                T Find<T>(string name) where T : Control => Session.All(editor).OfType<T>().Single(c => c.Name == name);
+                void Press(string button, params Action<Form>[] answers) => Session.Answer(() => Find<Button>(button).PerformClick(), answers);
+                TreeView tree = Find<TreeView>("treeAwards");
+                Assert.Equal("Film Prize", Find<ComboBox>("comboAwards").Text);
+                Assert.Equal(new[] { "Best Actor", "Best Score" }, tree.Nodes.Cast<TreeNode>().Select(n => n.Text));
+
+                Session.ClickNode(tree, tree.Nodes[0].Nodes.Cast<TreeNode>().Single(n => (string)n.Tag == "Won"));
+                Press("btAddMovieTitle", Type("New Film"));
+                Find<NumericUpDown>("numMovieYear").Value = 1999;
+                Press("btAddPerson", Type("Bo Park, Cy Dunn"));
+                Session.ClickNode(tree, Session.AllNodes(tree.Nodes[1]).Single(n => n.Text == "Other Film"));
+                Press("btRemoveEntry", Session.Press("Yes"));
+                Press("btAddCategory", Type("Best Sound"));
+                Press("btSave");
+
+                Assert.Equal(new[] {
+                    "Film Prize|2001|Best Actor|Moon Road|True|Ann Lee (1960)|2000",
+                    "Film Prize|2001|Best Actor|New Film|True|Bo Park, Cy Dunn|1999" }, Rows(database));
+
+                Press("btSaveToFile", Session.ChooseFile(file));
+                Assert.Contains("Bo Park, Cy Dunn", File.ReadAllText(file));
+                Press("btClose");
+                Assert.DoesNotContain(editor, Application.OpenForms.Cast<Form>());
+            }
+        }
     }
 }

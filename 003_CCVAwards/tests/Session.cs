@@ -62,10 +62,13 @@ namespace CCVPlugin.Tests
         public static IEnumerable<TreeNode> AllNodes(TreeNode node) =>
             new[] { node }.Concat(node.Nodes.Cast<TreeNode>().SelectMany(AllNodes));
 
-        /// <summary>Clicks the node as the mouse does: NodeMouseClick with the left button.</summary>
-        public static void ClickNode(TreeView tree, TreeNode node) =>
+        /// <summary>Clicks the node as the mouse does: it is selected, then NodeMouseClick with the left button.</summary>
+        public static void ClickNode(TreeView tree, TreeNode node)
+        {
+            tree.SelectedNode = node;
             typeof(TreeView).GetMethod("OnNodeMouseClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
                 .Invoke(tree, new object[] { new TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0) });
+        }
 
         public static string[] Texts(TreeNodeCollection nodes) =>
             nodes.Cast<TreeNode>().SelectMany(n => new[] { n.Text.Trim() }.Concat(Texts(n.Nodes))).ToArray();
