@@ -1,6 +1,6 @@
 Public Class clsCCVLoanInfo
     Private mUser As clsCCVUser
-    Private mLoanDue As Date
+    Private mLoanDue As Date = #12/30/1899#
 
     Public Property User() As clsCCVUser
         Get

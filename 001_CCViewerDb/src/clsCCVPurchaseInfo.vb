@@ -7,7 +7,7 @@ Imports System.Xml
 Public Class clsCCVPurchaseInfo
 
 	Private mPrice As Double
-	Private mDate As DateTime
+	Private mDate As DateTime = #12/30/1899#
 	Private mPurchasePlace As clsCCVRetailer
 	Private mCurrency As clsCCVCurrency
 

@@ -437,6 +437,7 @@ namespace CCVPlugin
 							// "DeletedInDVDProfiler" meta entry, and it is only marked when a
 							// matching viewer profile exists.
 							ccvProfile.MetaInfos.AddOrUpdateInfo("DeletedInDVDProfiler", "true");
+							mCCVDB.SaveToDB(ccvProfile.MetaInfos, profileID, true);
 						}
 					}
 					break;
