@@ -868,7 +868,7 @@ Partial Public Class clsCCVProfile
                         ' The shared episode from the TV show list is preferred, so all profiles
                         ' refer to the same object. A new episode is built from the row only when
                         ' the list does not contain it.
-                        Dim vEpisode As clsCCVEpisode = mDB.GetTVShows.GetEpisodeByID(vEpisodeRow("p.EpisodeID").ToString)
+                        Dim vEpisode As clsCCVEpisode = mDB.GetTVShows.GetEpisodeByID(vEpisodeRow(0).ToString)
                         If vEpisode Is Nothing Then
                             vEpisode = New clsCCVEpisode(vEpisodeRow)
                         End If

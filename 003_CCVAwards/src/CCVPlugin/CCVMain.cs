@@ -1859,10 +1859,10 @@ namespace CCVPlugin
 		private void ShowEpisode(object sender, EventArgs e)
 		{
 			ListView lstEpisodes = (ListView)EpisodesForm.Controls["listEpisodes"];
-			clsCCVEpisode SelectedEpisode = (clsCCVEpisode)lstEpisodes.FocusedItem.Tag;
-			InfoForm.DisplayInfos(SelectedEpisode.EpisodeID);
 			if (lstEpisodes.FocusedItem != null)
 			{
+				clsCCVEpisode SelectedEpisode = (clsCCVEpisode)lstEpisodes.FocusedItem.Tag;
+				InfoForm.DisplayInfos(SelectedEpisode.EpisodeID);
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelCast))
 				{
 					clsCCVCredits EpisodeCredits = SelectedEpisode.Cast;
