@@ -30,7 +30,7 @@ Public Class ctlEditInfos
             listInfoNames.Items.Clear()
             For Each Info In mAdditionalInfos
                 ' The row key is the info name, which btAddInfo_Click checks for duplicates.
-                With listInfoNames.Items.Add(Info.Name, Info.Name)
+                With listInfoNames.Items.Add(Info.Name, Info.Name, "")
                     ' Cells show GetString text, while the info keeps the stored value. Edits
                     ' convert back with GetRevString.
                     .SubItems.Add(mDB.GetString(Info.Type))
@@ -229,7 +229,7 @@ Public Class ctlEditInfos
             Exit Sub
         End If
 
-        Dim lItem As ListViewItem = listInfoNames.Items.Add(NewInfoName, NewInfoName)
+        Dim lItem As ListViewItem = listInfoNames.Items.Add(NewInfoName, NewInfoName, "")
         lItem.SubItems.Add("")
         lItem.SubItems.Add("")
         ' Type and category start empty, matching the two blank cells.
