@@ -203,6 +203,8 @@ Public Class clsCCVEpisode
 
     Public Sub New()
         Me.mRating = New clsCCVRating
+        ' Text fields start empty, as an episode read from the database has them.
+        Me.mTitle = "" : Me.mOriginalTitle = "" : Me.mSeason = "" : Me.mOverview = "" : Me.mNotes = "" : Me.mSeriesID = ""
     End Sub
 
     ''' <summary>

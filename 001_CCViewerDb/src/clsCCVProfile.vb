@@ -548,6 +548,11 @@ Partial Public Class clsCCVProfile
 
     Public Sub New()
         mRating = New clsCCVRating
+        ' Text fields start empty, as a profile read from the database has them.
+        mMediaType = "" : mTitle = "" : mOriginalTitle = "" : mCustomTitle = "" : mSortTitle = ""
+        mOriginalSortTitle = "" : mCustomSortTitle = "" : mEdition = "" : mCollectionNumber = ""
+        mCollectionType = "" : mUPC = "" : mCaseType = "" : mOverview = "" : mNotes = "" : mEastereggs = ""
+        mDataSource = "" : mLocality = "" : mCountryOfOrigin = "" : mMD5 = ""
     End Sub
 
     ''' <summary>

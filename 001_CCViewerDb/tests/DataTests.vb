@@ -1,0 +1,86 @@
+Public Class DataTests
+
+    Private Const Series As String = "<CCVTVCollection><Series><SeriesID>HD1</SeriesID><LanguageID></LanguageID>" &
+        "<OriginalTitle>Harbour Days</OriginalTitle><Title>Hafentage</Title><Seasons><Season><SeasonName>Season 1</SeasonName><Episodes>" &
+        "<Episode><EpisodeID>HD1E1</EpisodeID><EpisodeNumber>1</EpisodeNumber><OriginalTitle>Arrival</OriginalTitle><Title>Ankunft</Title>" &
+        "<Cast><CastMember><Name>Ann Lee</Name><Role>Mara</Role><BirthYear>1960</BirthYear></CastMember></Cast></Episode>" &
+        "</Episodes></Season></Seasons></Series><Series><SeriesID>CS2</SeriesID><LanguageID></LanguageID><OriginalTitle>Cold Shore</OriginalTitle>" &
+        "<Seasons><Season><SeasonName>Season 1</SeasonName><Episodes><Episode><EpisodeID>CS2E1</EpisodeID><EpisodeNumber>1</EpisodeNumber>" &
+        "<OriginalTitle>Ice</OriginalTitle></Episode></Episodes></Season></Seasons></Series></CCVTVCollection>"
+
+    Private Shared Function Shows(ByVal db As clsCCVDB) As String()
+        Return db.GetTVShows().Cast(Of clsCCVTVShow)().Select(Function(s) s.OriginalTitle).OrderBy(Function(t) t).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TVCollectionsAreExportedAndReadBack()
+        Dim source = NewDatabase()
+        source.ImportTVData(WriteFile(".xml", Series))
+        Dim all As String = TempFile(".xml"), chosen As String = TempFile(".7z"), android As String = TempFile(".xml")
+        source.ExportTVCollection(all, True)
+        source.ExportTVCollection(chosen, New List(Of String) From {"Key_CS2"}, False)
+        source.ExportTVCollectionForAndroid(android)
+
+        Dim copy = NewDatabase()
+        copy.ImportTVData(all)
+        Assert.Equal({"Cold Shore", "Harbour Days"}, Shows(copy))
+        Assert.Equal("Ann Lee", copy.GetTVShows().ItemByID("Key_HD1").Episodes.ItemByID("HD1E1").Cast.Cast(Of clsCCVCredit)().Single().FullName)
+        Dim one = NewDatabase()
+        one.ImportTVData(chosen)
+        Assert.Equal({"Cold Shore"}, Shows(one))
+        Assert.Contains("Arrival", IO.File.ReadAllText(android))
+    End Sub
+
+    <Fact>
+    Public Sub TablesAreBackedUpAndRestoredWhole()
+        Dim source = NewDatabase()
+        source.ImportProfiler3XML(WriteFile(".xml", Collection()))
+        source.AddAlias("Ann Lee", "Annie Lee", 1960)
+        Dim tables As String = TempFile(".xml")
+        source.ExportDatabaseTables(tables, False, False)
+        Dim backup As String = TempFile(".7z")
+        source.BackupDatabase(backup)
+
+        Dim copy = NewDatabase()
+        copy.ImportTables(tables)
+        Assert.Equal({"Moon Road", "Sun Lane"}, Titles(copy))
+        Assert.Equal("Ann Lee", copy.GetCommonName("Annie Lee", "1960"))
+        Dim listing As New ProcessStartInfo("7z", "l """ & backup & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Assert.Contains(Path.GetFileName(source.DatabasePath), Process.Start(listing).StandardOutput.ReadToEnd())
+    End Sub
+
+    <Fact>
+    Public Sub AliasesLeadToTheCommonNameAndItsAwards()
+        Dim db = NewDatabase()
+        db.ImportAward(WriteFile(".xml", "<Awards><Award Name=""Film Prize"" Year=""2001""><Category Name=""Best Actor""><Movie Name=""Moon Road"">Ann Lee</Movie></Category></Award></Awards>"))
+        db.ImportAliases(WriteFile(".xml", "<Aliases><Common Name=""Ann Lee"" BirthYear=""0""><Alias Name=""Annie Lee"" Comment=""stage name""/></Common></Aliases>"))
+        db.ImportAliases(WriteFile(".txt", "A. Lee;Ann Lee;initial" & vbNewLine))
+        db.AddAlias("Ann Lee", "Ann L.", 0)
+
+        For Each name As String In {"Annie Lee", "A. Lee", "Ann L."}
+            Assert.Equal("Ann Lee", db.GetCommonName(name, "0"))
+            Assert.Equal("Best Actor", db.FindAwardsForPerson(name, 0).Cast(Of clsCCVAward)().Single().Category)
+        Next
+        Dim exported As String = TempFile(".xml")
+        db.ExportAliases(exported)
+        Dim copy = NewDatabase()
+        copy.ImportAliases(exported)
+        Assert.Equal("Ann Lee", copy.GetCommonName("A. Lee", "0"))
+    End Sub
+
+    <Fact>
+    Public Sub SqlQueriesAreImportedListedAndExported()
+        Dim db = NewDatabase()
+        db.ImportSQLQueries(WriteFile(".xml", "<SQLQueries><SQLQuery><SQLName>Dramas</SQLName><SQLStatement>SELECT * FROM Genres WHERE Genre = 'Drama'</SQLStatement><IsFilter>True</IsFilter></SQLQuery></SQLQueries>"))
+        Dim query As clsCCVSQLQuery = db.GetSQLQueries().Cast(Of clsCCVSQLQuery)().Single()
+        Assert.Equal("Dramas", query.Name)
+        Assert.True(query.IsFilter)
+
+        Dim exported As String = TempFile(".7z")
+        db.ExportSQLQueries(exported)
+        Dim copy = NewDatabase()
+        copy.ImportSQLQueries(exported)
+        Assert.Equal("SELECT * FROM Genres WHERE Genre = 'Drama'", copy.GetSQLQueries().Cast(Of clsCCVSQLQuery)().Single().Statement)
+    End Sub
+
+End Class
