@@ -316,6 +316,7 @@ Partial Public Class clsCCVDB
                     SQL = SQL.Replace(" False", " 0")
                     SQL = SQL.Replace(" true", " 1")
                     SQL = SQL.Replace(" false", " 0")
+                    SQL = SQL.Replace("DELETE * FROM", "DELETE FROM")
                     cmd.CommandText = SQL
                     cmd.ExecuteNonQuery()
                     cmd.Dispose()

@@ -81,6 +81,11 @@ Public Class DataTests
         Dim copy = NewDatabase()
         copy.ImportSQLQueries(exported)
         Assert.Equal("SELECT * FROM Genres WHERE Genre = 'Drama'", copy.GetSQLQueries().Cast(Of clsCCVSQLQuery)().Single().Statement)
+
+        Dim replacement As New clsCCVSQLQueries
+        replacement.AddSQLQuery(New clsCCVSQLQuery With {.Name = "Comedies", .Statement = "SELECT * FROM Genres WHERE Genre = 'Comedy'"})
+        copy.SaveToDB(replacement, True)
+        Assert.Equal({"Comedies"}, copy.GetSQLQueries().Cast(Of clsCCVSQLQuery)().Select(Function(q) q.Name))
     End Sub
 
 End Class
