@@ -9,13 +9,6 @@ namespace CCVPlugin.Tests
 {
     public class InfoTranslationTests
     {
-        private static string NewDatabase()
-        {
-            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".db3");
-            new clsCCVDB().CreateDatabase(file);
-            return file;
-        }
-
         /// <summary>An answer for the info editor: adds each name with its value, removes the others named; OK.</summary>
         private static Action<Form> EditInfos(string[] add, string[] values, string[] remove) => dialog =>
         {
@@ -45,7 +38,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void AdditionalInfoIsAddedChangedAndRemovedForTheDisplayedProfile()
         {
-            string database = NewDatabase();
+            string database = Session.NewDatabase();
             using (var session = new Session(database))
             {
                 session.Click("View\\Windows", "Additional Info");
@@ -68,7 +61,7 @@ namespace CCVPlugin.Tests
             Directory.CreateDirectory(folder);
             string file = Path.Combine(folder, "German.xml");
             File.WriteAllText(file, "<Strings><String Original=\"Awards\">Auszeichnungen</String><String Original=\"Episodes\">Folgen</String></Strings>");
-            using (var session = new Session(NewDatabase()))
+            using (var session = new Session(Session.NewDatabase()))
             {
                 if (session.Item("Tools\\CCVPlugin\\Translation", "Use Translation").Checked)
                     session.Click("Tools\\CCVPlugin\\Translation", "Use Translation");

@@ -11,13 +11,6 @@ namespace CCVPlugin.Tests
     {
         private static readonly string SampleCollection = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Collection.xml"));
 
-        private static string NewDatabase()
-        {
-            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".db3");
-            new clsCCVDB().CreateDatabase(file);
-            return file;
-        }
-
         private static clsCCVProfile Profile(string database, string id)
         {
             var db = new clsCCVDB();
@@ -34,7 +27,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void SyncImportsTheDisplayedProfileOrTheFlaggedOnes()
         {
-            string database = NewDatabase();
+            string database = Session.NewDatabase();
             using (var session = new Session(database, SampleCollection))
             {
                 session.Select("098765432109.2");
@@ -66,7 +59,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void AutoSyncReimportsChangedProfilesAndDeletionsAreMarked()
         {
-            string database = NewDatabase();
+            string database = Session.NewDatabase();
             using (var session = new Session(database, SampleCollection))
             {
                 if (session.Item("Tools\\CCVPlugin\\Sync", "Auto-Sync Viewer Profile").Checked)
@@ -90,7 +83,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void SyncButtonFollowsItsMenuCheck()
         {
-            using (var session = new Session(NewDatabase(), SampleCollection))
+            using (var session = new Session(Session.NewDatabase(), SampleCollection))
             {
                 ToolStrip toolbar = session.Host.Controls.OfType<ToolStrip>().Single(t => !(t is MenuStrip) && !(t is StatusStrip));
                 bool shown = session.Item("Tools\\CCVPlugin\\Sync", "Show CCV Sync Button").Checked;
@@ -111,7 +104,7 @@ namespace CCVPlugin.Tests
         {
             string folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
             Directory.CreateDirectory(folder);
-            using (var session = new Session(NewDatabase(), SampleCollection))
+            using (var session = new Session(Session.NewDatabase(), SampleCollection))
             {
                 foreach (string name in new[] { "All.xml", "All.zip", "All.7z" })
                     session.Click("File", "Export Profile Database including Viewer data...", Session.ChooseFile(Path.Combine(folder, name)));
@@ -131,7 +124,7 @@ namespace CCVPlugin.Tests
             Assert.Single(flagged.SelectNodes("/Collection/DVD").Cast<System.Xml.XmlNode>());
             foreach (string packed in new[] { "All.zip", "All.7z" })
             {
-                string database = NewDatabase();
+                string database = Session.NewDatabase();
                 var db = new clsCCVDB();
                 db.Open(database);
                 db.ImportProfiler3XML(Path.Combine(folder, packed));
@@ -143,7 +136,7 @@ namespace CCVPlugin.Tests
         public void ExportHeadshotsWritesEachPersonOnce()
         {
             string folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
-            using (var session = new Session(NewDatabase(), SampleCollection))
+            using (var session = new Session(Session.NewDatabase(), SampleCollection))
             {
                 Directory.CreateDirectory(Path.Combine(session.Folder, "Headshots", "Crew"));
                 File.WriteAllBytes(Path.Combine(session.Folder, "Headshots", "Crew", "Cy Dunn.jpg"), new byte[] { 1, 2, 3 });
@@ -162,7 +155,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void CastAndCrewPanelsListTheSelectedProfile()
         {
-            string database = NewDatabase();
+            string database = Session.NewDatabase();
             using (var session = new Session(database, SampleCollection))
             {
                 session.Click("View\\Windows", "Cast (CCV)");

@@ -39,12 +39,19 @@ namespace CCVPlugin.Tests
             Answer(() => Host.SendEvent(200, null), File.Exists((string)Setting("DatabasePath")) ? new Action<Form>[0] : new[] { Press("OK") });
         }
 
+        public static string NewDatabase()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".db3");
+            new CCViewerDb.clsCCVDB().CreateDatabase(file);
+            return file;
+        }
+
         /// <summary>A new viewer database with an award of the profile "Moon Road" (2000) and of Ann Lee.</summary>
         public static string AwardDatabase()
         {
-            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".db3");
+            string file = NewDatabase();
             var db = new CCViewerDb.clsCCVDB();
-            db.CreateDatabase(file);
+            db.Open(file);
             string awards = Path.ChangeExtension(file, ".xml");
             File.WriteAllText(awards, "<Awards><Award Name=\"Film Prize\" Year=\"2001\"><Category Name=\"Best Actor\">" +
                 "<Movie Name=\"Moon Road\" Year=\"2000\" Won=\"true\">Ann Lee (1960)</Movie></Category>" +

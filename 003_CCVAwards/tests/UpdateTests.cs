@@ -10,13 +10,6 @@ namespace CCVPlugin.Tests
 {
     public class UpdateTests
     {
-        private static string NewDatabase()
-        {
-            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".db3");
-            new clsCCVDB().CreateDatabase(file);
-            return file;
-        }
-
         /// <summary>An answer for the selection of server entries: they are listed as expected; OK.</summary>
         private static Action<Form> Listed(params string[] entries) => dialog =>
         {
@@ -28,7 +21,7 @@ namespace CCVPlugin.Tests
         [Fact]
         public void OnlineUpdatesListDownloadAndImportTheServersEntries()
         {
-            string database = NewDatabase();
+            string database = Session.NewDatabase();
             using (var server = new UpdateServer.UpdateServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"), 0))
             using (var session = new Session(database, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "Collection.xml"))))
             {
@@ -60,7 +53,7 @@ namespace CCVPlugin.Tests
             int port;
             using (var server = new UpdateServer.UpdateServer(Path.GetTempPath(), 0))
                 port = server.Port;
-            using (var session = new Session(NewDatabase()))
+            using (var session = new Session(Session.NewDatabase()))
             {
                 WebRequest.DefaultWebProxy = new WebProxy("http://127.0.0.1:" + port);
                 Action<Form> error = dialog =>
