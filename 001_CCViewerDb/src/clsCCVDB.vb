@@ -1,4 +1,4 @@
-﻿Imports System.Data.OleDb
+Imports System.Data.OleDb
 Imports Microsoft.Win32
 Imports System.Data.SQLite
 Imports System.Data.SqlClient

@@ -76,20 +76,14 @@ namespace CCVAwards
                     break;
                 case "Category":
                    {
-                        string categoryYear;
                         string Category;
                         if (category.LastIndexOf("(") != -1)
                         {
-                            // "Best Actor (1995)" gives year "1995" and category "Best Actor".
-                            // Without parentheses the year is 0.
-                            categoryYear = category.Substring(category.LastIndexOf("(") + 1, 
-                                category.LastIndexOf(")") - category.LastIndexOf("(") - 1);
-
+                            // "Best Actor (1995)" gives category "Best Actor".
                             Category = category.Substring(0, category.LastIndexOf("(") - 1);
                         }
                         else
                         {
-                            categoryYear = "0";
                             Category = category;
                         }
                         // The tag "Category|award|year|category" names the award and year to show.
