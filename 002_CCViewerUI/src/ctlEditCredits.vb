@@ -240,8 +240,8 @@ Public Class ctlEditCredits
     End Sub
     Private Sub gridCredits_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles gridCredits.DataError
         MessageBox.Show(e.Exception.Message)
-        ' The rejected value is replaced by an empty string so the cell can be left.
-        gridCredits.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
+        ' The rejected value is dropped: the cell gets back its last valid value and can be left.
+        gridCredits.CancelEdit()
     End Sub
     Private Sub gridCredits_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles gridCredits.EditingControlShowing
         If Not CBool(gridSource.DataSource.IsCast) Then

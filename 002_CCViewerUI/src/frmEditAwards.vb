@@ -371,7 +371,7 @@ Public Class frmEditAwards
             Dim NewYear As String
             NewYear = mCCVTools.InputText(Me.mDB.GetString("Enter new year:"), mDB.GetString("Enter Year"), "", Me)
             ' Years must be numeric and at most 3000, the same limit as numMovieYear.Maximum.
-            If NewYear.ToString = "" OrElse Not IsNumeric(NewYear) OrElse CDbl(NewYear) > 3000 Then Exit Sub
+            If NewYear = "" OrElse Not IsNumeric(NewYear) OrElse CDbl(NewYear) > 3000 Then Exit Sub
             If Me.comboYear.Items.Contains(NewYear) Then Me.comboYear.Text = NewYear
             Me.comboYear.Items.Add(NewYear)
             Me.comboYear.Text = NewYear

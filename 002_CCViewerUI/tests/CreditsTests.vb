@@ -68,4 +68,37 @@ Public Class CreditsTests
         Assert.Contains("Lee", copied.Root.Elements("Actors").Elements("Actor").Attributes("LastName").Select(Function(a) a.Value))
     End Sub
 
+    <Fact>
+    Public Sub RejectedBirthYearIsReportedAndEditingGoesOn()
+        Dim db As New clsCCVDB()
+        db.CreateDatabase(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db3"))
+        Dim profile As New clsCCVProfile("Key_2") With {.Title = "Sun Lane"}
+        profile.Save()
+        Dim tools As New clsCCVTools()
+        tools.CCVDB = db
+        Dim shown As String = Nothing
+
+        Answer(Sub() tools.EditCredits(profile, True),
+               Sub(dialog)
+                   Dim grid As DataGridView = FindAll(dialog).OfType(Of DataGridView)().Single(Function(g) g.Name = "gridCredits")
+                   Dim source As BindingSource = grid.DataSource
+                   Dim credit As clsCCVCredit = source.AddNew()
+                   credit.FullName = "Ann Lee"
+                   credit.BirthYear = 1960
+                   source.EndEdit()
+                   grid.CurrentCell = grid.Rows(0).Cells("clnBirthYear")
+                   grid.BeginEdit(True)
+                   grid.EditingControl.Text = "abc"
+                   Answer(Sub() grid.EndEdit(),
+                          Sub(message)
+                              shown = message.Text
+                              message.Close()
+                          End Sub)
+                   FindAll(dialog).OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+               End Sub)
+
+        Assert.NotNull(shown)
+        Assert.Equal({1960}, New clsCCVProfile("Key_2").Cast.Cast(Of clsCCVCredit)().Select(Function(c) c.BirthYear).ToArray())
+    End Sub
+
 End Class

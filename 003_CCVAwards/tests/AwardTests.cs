@@ -62,6 +62,32 @@ namespace CCVPlugin.Tests
         }
 
         [Fact]
+        public void AFileOfTheWrongKindIsReportedWithTheLibrarysMessage()
+        {
+            string wrong = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
+            File.WriteAllText(wrong, "<Collection/>");
+            string shown = null;
+            Action<Form> message = box =>
+            {
+                shown = box.Text + ": " + typeof(Form).Assembly.GetType("System.Windows.Forms.MessageBox+MessageBoxForm")
+                    .GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(box);
+                Session.Press("OK")(box);
+            };
+            using (var session = new Session(Session.NewDatabase()))
+            {
+                session.Click("Tools\\CCVPlugin\\Awards", "Import...", Session.ChooseFile(wrong), message);
+                Assert.Equal("Error: Given file does not contain any valid award data", shown);
+                session.Click("Tools\\CCVPlugin\\TV Series", "Import...", Session.ChooseFile(wrong), message);
+                Assert.Equal("Error: XML File is not a TV collection file", shown);
+                session.Click("Tools\\CCVPlugin\\Translation", "Import...", Session.ChooseFile(wrong), message);
+                Assert.Equal("Error: File is not a translation file", shown);
+                File.WriteAllText(wrong, "<CCVTVCollection>\n<Series>");
+                session.Click("Tools\\CCVPlugin\\TV Series", "Import...", Session.ChooseFile(wrong), message);
+                Assert.StartsWith("Line: 2 - Position: ", shown);
+            }
+        }
+
+        [Fact]
         public void ExportedFilesOfEachFormatImportToTheSameAwards()
         {
             string database = Session.AwardDatabase();
@@ -167,6 +193,8 @@ namespace CCVPlugin.Tests
                 void Press(string button, params Action<Form>[] answers) => Session.Answer(() => Find<Button>(button).PerformClick(), answers);
                 TreeView tree = Find<TreeView>("treeAwards");
                 Assert.Equal("Film Prize", Find<ComboBox>("comboAwards").Text);
+                Press("btAddYear", Session.Press("Cancel"));
+                Assert.Equal(new[] { "2001" }, Find<ComboBox>("comboYear").Items.Cast<string>());
                 Assert.Equal(new[] { "Best Actor", "Best Score" }, tree.Nodes.Cast<TreeNode>().Select(n => n.Text));
 
                 Session.ClickNode(tree, tree.Nodes[0].Nodes.Cast<TreeNode>().Single(n => (string)n.Tag == "Won"));

@@ -42,9 +42,13 @@ namespace CCVPlugin.Tests
             using (var session = new Session(database))
             {
                 session.Click("View\\Windows", "Additional Info");
+                WebBrowser page = PageKeeper.Into(session.Panel("Infos").OfType<WebBrowser>().Single());
                 session.Select("111");
                 session.Click("Tools\\CCVPlugin\\Profile", "Edit Additional Info...", EditInfos(new[] { "Studio", "Note" }, new[] { "North", "Night shoot" }, new string[0]));
                 session.Click("", "Edit Additional Info...", EditInfos(new[] { "Studio" }, new[] { "South" }, new[] { "Note" }));
+                Assert.Contains("new CCV_Info(\"Studio\", \"South\", ", page.DocumentText);
+                session.Select("222");
+                Assert.DoesNotContain("Studio", page.DocumentText);
                 session.Click("View\\Windows", "Additional Info");
                 Assert.False(session.Window("Infos").Visible);
             }

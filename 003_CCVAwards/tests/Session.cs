@@ -141,4 +141,37 @@ namespace CCVPlugin.Tests
             Host.Dispose();
         }
     }
+
+    /// <summary>
+    /// Mono's WebBrowser has no HTML engine here, so its DocumentText reads back empty. Put in place
+    /// of the browser's engine, this keeps the page it is given, and DocumentText reads it back; it
+    /// stands for the document, its elements and the navigation too, doing nothing there.
+    /// </summary>
+    sealed class PageKeeper : System.Runtime.Remoting.Proxies.RealProxy, System.Runtime.Remoting.IRemotingTypeInfo
+    {
+        private string page = "";
+
+        private PageKeeper() : base(Type.GetType("Mono.WebBrowser.IWebBrowser, Mono.WebBrowser")) { }
+
+        public static WebBrowser Into(WebBrowser browser)
+        {
+            typeof(WebBrowserBase).GetField("webHost", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                .SetValue(browser, new PageKeeper().GetTransparentProxy());
+            return browser;
+        }
+
+        public string TypeName { get; set; }
+
+        public bool CanCastTo(Type type, object o) => true;
+
+        public override System.Runtime.Remoting.Messaging.IMessage Invoke(System.Runtime.Remoting.Messaging.IMessage message)
+        {
+            var call = (System.Runtime.Remoting.Messaging.IMethodCallMessage)message;
+            Type type = ((System.Reflection.MethodInfo)call.MethodBase).ReturnType;
+            object result = type.IsInterface ? GetTransparentProxy() : type.IsValueType && type != typeof(void) ? Activator.CreateInstance(type) : null;
+            if (call.MethodName == "set_OuterHTML") page = (string)call.Args[0];
+            if (call.MethodName == "get_OuterHTML") result = page;
+            return new System.Runtime.Remoting.Messaging.ReturnMessage(result, null, 0, call.LogicalCallContext, call);
+        }
+    }
 }

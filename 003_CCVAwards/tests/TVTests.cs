@@ -96,6 +96,7 @@ namespace CCVPlugin.Tests
                 session.Select("111");
                 session.Click("", "Assign Episodes...", AssignFirstEpisode);
                 ListView episodes = session.Panel("Episodes").OfType<ListView>().Single();
+                WebBrowser page = PageKeeper.Into(session.Panel("Infos").OfType<WebBrowser>().Single());
                 Assert.Equal("Ankunft", episodes.Items.Cast<ListViewItem>().Single().SubItems[1].Text);
 
                 session.Click("Tools\\CCVPlugin\\TV Series", "Use Original Episode Titles");
@@ -125,6 +126,7 @@ namespace CCVPlugin.Tests
                 session.Select("222");
                 session.Select("111");
                 ListView episodes = session.Panel("Episodes").OfType<ListView>().Single();
+                WebBrowser page = PageKeeper.Into(session.Panel("Infos").OfType<WebBrowser>().Single());
                 Raise(episodes, "OnClick");
 
                 episodes.FocusedItem = episodes.Items[0];
@@ -143,6 +145,8 @@ namespace CCVPlugin.Tests
                     Session.All(dialog).OfType<TextBox>().Single(t => t.Name == "textValue").Text = "Great";
                     Session.Press("OK")(dialog);
                 });
+                Raise(episodes, "OnClick");
+                Assert.Contains("new CCV_Info(\"Rating\", \"Great\", ", page.DocumentText);
             }
             var db = new clsCCVDB();
             db.Open(database);

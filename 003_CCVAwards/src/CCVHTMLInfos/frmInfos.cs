@@ -31,10 +31,6 @@ namespace CCVHTMLInfos
         {
             if (mCCVDB.IsDBOpen)
             {
-                // IDs are accepted with or without the "Key_" prefix. Lookups always use the
-                // prefixed form.
-                if (!ProfileID.StartsWith("Key_")) ProfileID = "Key_" + ProfileID;
-
                 clsCCVInfos infos = mCCVDB.GetAdditionalInfosByProfileID(ProfileID);
 
                 string javaScriptArea = "function CCV_Info(infoName, infoValue, infoType)\n";

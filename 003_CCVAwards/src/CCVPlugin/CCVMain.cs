@@ -8,6 +8,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
 using System.Data.OleDb;
+using System.Linq;
 using System.Drawing;
 using System.Runtime.InteropServices;
 using System.Text;
@@ -268,6 +269,22 @@ namespace CCVPlugin
 			// This takes each panel's menu check mark from the real visibility of its host window.
 			// Panels that have not been created yet are left as they are.
 			SetHostWinVisibleFlags();
+		}
+
+		/// <summary>
+		/// Shows an error message of the viewer database. Its arguments fill the message; an
+		/// argument after those it uses is the title, filled by the ones after it.
+		/// </summary>
+		private void ShowErrorMessage(object sender, ProgressEventArgs e)
+		{
+			object[] Args = e.MessageArguments ?? new object[0];
+			int Used = 0;
+			foreach (System.Text.RegularExpressions.Match Placeholder in System.Text.RegularExpressions.Regex.Matches(e.Message, @"\{(\d+)"))
+			{
+				Used = Math.Max(Used, int.Parse(Placeholder.Groups[1].Value) + 1);
+			}
+			string Title = Args.Length > Used ? String.Format(Args[Used].ToString(), Args.Skip(Used + 1).ToArray()) : "";
+			MessageBox.Show(String.Format(GetString(e.Message), Args), Title == "" ? GetString("Error") : Title, MessageBoxButtons.OK, MessageBoxIcon.Error);
 		}
 
 		/// <summary>
@@ -792,6 +809,7 @@ namespace CCVPlugin
 						// target and method. Delegate equality lets -= detach the original, so the
 						// disposed progress form gets no later events.
 						mCCVDB.EVT_MAX_VALUE_SET += new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+						mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						mCCVDB.EVT_ITEM_PROCESSED += new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 						mCCVDB.EVT_SUBINFO += new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 						mCCVDB.EVT_INFO += new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -807,6 +825,7 @@ namespace CCVPlugin
 						// before it is closed.
 						mCCVDB.RaiseEventInfo(GetString("Finished"));
 						mCCVDB.EVT_MAX_VALUE_SET -= new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+						mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						mCCVDB.EVT_ITEM_PROCESSED -= new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 						mCCVDB.EVT_SUBINFO -= new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 						mCCVDB.EVT_INFO -= new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -834,6 +853,7 @@ namespace CCVPlugin
 					{
 						frmProgress frmProgress = new frmProgress();
 						mCCVDB.EVT_MAX_VALUE_SET += new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+						mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						mCCVDB.EVT_ITEM_PROCESSED += new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 						mCCVDB.EVT_SUBINFO += new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 						mCCVDB.EVT_INFO += new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -843,6 +863,7 @@ namespace CCVPlugin
 						//Import TV Series Collection file
 						mCCVDB.ImportTVData(dlgTVSeriesFileImport.FileName);
 						mCCVDB.EVT_MAX_VALUE_SET -= new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+						mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						mCCVDB.EVT_ITEM_PROCESSED -= new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 						mCCVDB.EVT_SUBINFO -= new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 						mCCVDB.EVT_INFO -= new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -913,6 +934,7 @@ namespace CCVPlugin
 				{
 					frmProgress frmProgress = new frmProgress();
 					mCCVDB.EVT_MAX_VALUE_SET += new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+					mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 					mCCVDB.EVT_ITEM_PROCESSED += new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 					mCCVDB.EVT_INFO += new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
 					mCCVDB.EVT_SUBINFO += new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
@@ -931,6 +953,7 @@ namespace CCVPlugin
 						mCCVDB.ImportSingleProfiler3XML(sXML);
 					}
 					mCCVDB.EVT_MAX_VALUE_SET -= new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+					mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 					mCCVDB.EVT_ITEM_PROCESSED -= new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 					mCCVDB.EVT_INFO -= new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
 					mCCVDB.EVT_SUBINFO -= new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
@@ -1042,7 +1065,7 @@ namespace CCVPlugin
 				if (frmEditInfo.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 				{
 					mCCVDB.SaveToDB(ctlEditInf.AdditionalInfos, "Key_" + Profile.GetProfileID(), false);
-					InfoForm.DisplayInfos(Profile.GetProfileID());
+					InfoForm.DisplayInfos("Key_" + Profile.GetProfileID());
 				}
 			}
 			#endregion
@@ -1155,7 +1178,9 @@ namespace CCVPlugin
 					dlgTranslationFileImport.Title = GetString("Import Translation File");
 					if (dlgTranslationFileImport.ShowDialog() == System.Windows.Forms.DialogResult.OK)
 					{
+						mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						mCCVDB.ImportTranslation(dlgTranslationFileImport.FileName);
+						mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 						if (mCCVDB.UseTranslation)
 						{
 							UnregisterMenuItems();
@@ -1191,6 +1216,7 @@ namespace CCVPlugin
 					}
 					frmProgress frmProgress = new frmProgress();
 					mCCVDB.EVT_MAX_VALUE_SET += new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+					mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 					mCCVDB.EVT_ITEM_PROCESSED += new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 					mCCVDB.EVT_SUBINFO += new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 					mCCVDB.EVT_INFO += new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -1224,6 +1250,7 @@ namespace CCVPlugin
 					// The progress maximum set above counts the preparation loop.
 					mCCVDB.ExportProfiler3(dlgExportDatabase.FileName, ProfilesToSave, true, true, false, true);
 					mCCVDB.EVT_MAX_VALUE_SET -= new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+					mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 					mCCVDB.EVT_ITEM_PROCESSED -= new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 					mCCVDB.EVT_SUBINFO -= new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
 					mCCVDB.EVT_INFO -= new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
@@ -1287,6 +1314,7 @@ namespace CCVPlugin
 			string Path = folderBrowserDlg.SelectedPath;
 			frmProgress frmProgress = new frmProgress();
 			mCCVDB.EVT_MAX_VALUE_SET += new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+			mCCVDB.EVT_ERROR_MSG += new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 			mCCVDB.EVT_ITEM_PROCESSED += new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 			mCCVDB.EVT_INFO += new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
 			mCCVDB.EVT_SUBINFO += new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
@@ -1343,6 +1371,7 @@ namespace CCVPlugin
 			}
 
 			mCCVDB.EVT_MAX_VALUE_SET -= new clsCCVDB.EVT_MAX_VALUE_SETEventHandler(frmProgress.ProgressSetMaxValue);
+			mCCVDB.EVT_ERROR_MSG -= new clsCCVDB.EVT_ERROR_MSGEventHandler(ShowErrorMessage);
 			mCCVDB.EVT_ITEM_PROCESSED -= new clsCCVDB.EVT_ITEM_PROCESSEDEventHandler(frmProgress.ProgressIncrease);
 			mCCVDB.EVT_INFO -= new clsCCVDB.EVT_INFOEventHandler(frmProgress.AddInfo);
 			mCCVDB.EVT_SUBINFO -= new clsCCVDB.EVT_SUBINFOEventHandler(frmProgress.AddSubInfo);
@@ -1540,7 +1569,7 @@ namespace CCVPlugin
 				}
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelInfos))
 				{
-					InfoForm.DisplayInfos(SourceDVD.GetProfileID());
+					InfoForm.DisplayInfos("Key_" + SourceDVD.GetProfileID());
 				}
 				clsCCVProfile Profile = new clsCCVProfile("Key_" + SourceDVD.GetProfileID());
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelEpisodes))
