@@ -239,11 +239,10 @@ Partial Public Class clsCCVDB
                 cmd.Dispose()
             Case ".db3"
                 Dim cmd As SQLiteCommand = con.CreateCommand
-                ' This is a plain text replacement over the whole statement, quoted values
-                ' included. Only the capitalised forms are mapped here, while ExecuteSQL also
-                ' maps lower case.
-                SQL = SQL.Replace(" True", " 1")
-                SQL = SQL.Replace(" False", " 0")
+                ' SQLite takes no SELECT in parentheses as a part of a UNION, as Jet does: each
+                ' becomes a subquery.
+                If SQL.StartsWith("(SELECT") Then SQL = "SELECT * FROM " & SQL
+                SQL = SQL.Replace("UNION (SELECT", "UNION SELECT * FROM (SELECT")
                 cmd.CommandText = SQL
                 Dim rd As SQLiteDataReader = cmd.ExecuteReader
                 dt.Load(rd)
@@ -312,10 +311,6 @@ Partial Public Class clsCCVDB
                 Case ".db3"
                     Dim cmd As SQLiteCommand = con.CreateCommand
                     cmd.Connection = CType(con, SQLiteConnection)
-                    SQL = SQL.Replace(" True", " 1")
-                    SQL = SQL.Replace(" False", " 0")
-                    SQL = SQL.Replace(" true", " 1")
-                    SQL = SQL.Replace(" false", " 0")
                     SQL = SQL.Replace("DELETE * FROM", "DELETE FROM")
                     cmd.CommandText = SQL
                     cmd.ExecuteNonQuery()

@@ -1020,7 +1020,7 @@ Module modImport
                           Case Else
                             tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "''"
                         End Select
-                      Case GetType(System.Type).GetType("System.Integer"), GetType(System.Type).GetType("System.Int32")
+                      Case GetType(System.Type).GetType("System.Integer"), GetType(System.Type).GetType("System.Int32"), GetType(System.Type).GetType("System.Int64")
                         tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "0"
                       Case GetType(System.Type).GetType("System.Double")
                         tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "0"
@@ -2346,7 +2346,7 @@ L0:
     For Each ColType In Localities
       If ColType.Value = strTemp Then
         tmpLocality = ColType.Key
-        tmpKey &= "." & tmpLocality
+        If Not tmpLocality = 0 Then tmpKey &= "." & tmpLocality
         Exit For
       End If
     Next

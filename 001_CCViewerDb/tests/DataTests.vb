@@ -34,8 +34,8 @@ Public Class DataTests
     <Fact>
     Public Sub TablesAreBackedUpAndRestoredWhole()
         Dim source = NewDatabase()
-        source.ImportProfiler3XML(WriteFile(".xml", Collection()))
-        source.AddAlias("Ann Lee", "Annie Lee", 1960)
+        source.ImportProfiler3XML(WriteFile(".xml", Collection().Replace("<Region>1</Region>", "<Region>0</Region>")))
+        source.AddAlias("Ann Lee", "Annie Lee", 0)
         Dim tables As String = TempFile(".xml")
         source.ExportDatabaseTables(tables, False, False)
         Dim backup As String = TempFile(".7z")
@@ -44,9 +44,27 @@ Public Class DataTests
         Dim copy = NewDatabase()
         copy.ImportTables(tables)
         Assert.Equal({"Moon Road", "Sun Lane"}, Titles(copy))
-        Assert.Equal("Ann Lee", copy.GetCommonName("Annie Lee", "1960"))
+        Assert.Equal("Ann Lee", copy.GetCommonName("Annie Lee", "0"))
+        Assert.Equal(1, New clsCCVProfile("Key_111").Regions.Count)
         Dim listing As New ProcessStartInfo("7z", "l """ & backup & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Assert.Contains(Path.GetFileName(source.DatabasePath), Process.Start(listing).StandardOutput.ReadToEnd())
+    End Sub
+
+    <Fact>
+    Public Sub SqlWrittenForJetRunsOnADb3AndLeavesTextAsItWas()
+        Dim db = NewDatabase()
+        db.ImportProfiler3XML(WriteFile(".xml", "<Collection>" &
+            Profile("111", "A True Story", 2000, "Ann Lee").Replace("About A True Story.", "It is false, true.") &
+            Profile("222", "Sun Lane", 2003, "Bo Park").Replace("BirthYear=""1955""", "BirthYear=""1972""") & "</Collection>"))
+        Dim story As New clsCCVProfile("Key_111")
+        Assert.Equal("A True Story", story.Title)
+        Assert.Equal("It is false, true.", story.Overview)
+        Assert.Equal("integer", db.OpenRecordSet("SELECT typeof(IsCast) FROM CastCrew WHERE Name = 'Ann Lee' AND IsCast = 1").Rows(0)(0))
+
+        db.RemoveUnneededBirthYears()
+        Assert.Equal(0, story.Cast.Cast(Of clsCCVCredit)().Single().BirthYear)
+        Assert.Equal(1955, New clsCCVProfile("Key_111").Crew.Cast(Of clsCCVCredit)().Single().BirthYear)
+        Assert.Equal(1972, New clsCCVProfile("Key_222").Crew.Cast(Of clsCCVCredit)().Single().BirthYear)
     End Sub
 
     <Fact>
