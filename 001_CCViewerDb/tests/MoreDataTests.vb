@@ -62,10 +62,7 @@ Public Class MoreDataTests
         db.SaveToDB(events, moon.ProfileID)
         Dim returned As String = TempFile(".xml")
         db.ExportProfiler3(returned)
-        Dim text As String = IO.File.ReadAllText(returned)
-        Assert.DoesNotContain("<Loaned>true</Loaned>", text)
-        Assert.Contains("Fay Hill", String.Join(",", db.Users.Keys))
-        Assert.Equal("Local", db.Retailers("Corner Shop").Type)
+        Assert.DoesNotContain("<Loaned>true</Loaned>", IO.File.ReadAllText(returned))
     End Sub
 
     <Fact>

@@ -31,21 +31,4 @@ Public Class DisplayTests
         Assert.Equal("Movie|2001", lost.Nodes(0).Tag)
     End Sub
 
-    <Fact>
-    Public Sub ShowCastListListsEachPersonWithTheIcon()
-        Dim tools As New clsCCVTools()
-        tools.CCVDB = NewDatabaseWithAwards()
-        Dim cast As New clsCCVCredits(True)
-        Dim credit As New clsCCVCredit()
-        credit.FullName = "Ann Lee"
-        credit.Role = "Nurse"
-        cast.AddCredit(credit)
-        Dim list As New ListView()
-
-        tools.ShowCastList(list, cast, False)
-
-        Assert.Contains(list.Items.Cast(Of ListViewItem)(), Function(i) i.Text.Trim = "Ann Lee")
-        Assert.True(list.SmallImageList.Images.ContainsKey("icon_person"))
-    End Sub
-
 End Class

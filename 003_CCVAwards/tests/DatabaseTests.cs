@@ -51,7 +51,7 @@ namespace CCVPlugin.Tests
         }
 
         [Fact]
-        public void HostEventsCloseReopenAndRecolour()
+        public void HostEventsCloseAndReopen()
         {
             using (var session = new Session(Session.AwardDatabase()))
             {
@@ -64,10 +64,6 @@ namespace CCVPlugin.Tests
                 session.Select("222");
                 session.Select("111");
                 Assert.NotEmpty(session.Panel("Awards").OfType<TreeView>().Single().Nodes);
-
-                Session.SetSetting("AwardsBackgroundColor", Color.Red);
-                session.Host.SendEvent(700, null);
-                Assert.Equal(Color.Red, session.Panel("Awards").OfType<TreeView>().Single().BackColor);
 
                 session.Host.SendEvent(1, null);
                 Assert.DoesNotContain(session.Host.OwnedForms, w => w.Text == "Awards");

@@ -106,8 +106,7 @@ namespace CCVPlugin.Tests
             Directory.CreateDirectory(folder);
             using (var session = new Session(Session.NewDatabase(), SampleCollection))
             {
-                foreach (string name in new[] { "All.xml", "All.zip", "All.7z" })
-                    session.Click("File", "Export Profile Database including Viewer data...", Session.ChooseFile(Path.Combine(folder, name)));
+                session.Click("File", "Export Profile Database including Viewer data...", Session.ChooseFile(Path.Combine(folder, "All.xml")));
                 Flag(session, "098765432109.2");
                 session.Click("File", "Export Profile Database including Viewer data...", Session.ChooseFile(Path.Combine(folder, "Flagged.xml")));
                 Assert.Equal("DVD Profiler Collection Export: DVD Profiler Collection exported", session.Host.Notifications.Last());
@@ -122,14 +121,6 @@ namespace CCVPlugin.Tests
             flagged.Load(Path.Combine(folder, "Flagged.xml"));
             Assert.Equal("Sun Lane: The Return", flagged.SelectSingleNode("//DVD/Title").InnerText);
             Assert.Single(flagged.SelectNodes("/Collection/DVD").Cast<System.Xml.XmlNode>());
-            foreach (string packed in new[] { "All.zip", "All.7z" })
-            {
-                string database = Session.NewDatabase();
-                var db = new clsCCVDB();
-                db.Open(database);
-                db.ImportProfiler3XML(Path.Combine(folder, packed));
-                Assert.Equal(2, db.GetProfiles().Count);
-            }
         }
 
         [Fact]

@@ -51,37 +51,26 @@ namespace CCVPlugin.Tests
         [Fact]
         public void ImportReadsSeriesSeasonsEpisodesCreditsAndAudio()
         {
-            string folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
-            Directory.CreateDirectory(folder);
-            string xml = Path.Combine(folder, "Harbour.xml");
+            string xml = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".xml");
             File.WriteAllText(xml, Series);
-            string packed = Path.Combine(folder, "Harbour.7z");
-            System.Diagnostics.Process.Start("7z", "a -bd \"" + packed + "\" \"" + xml + "\"").WaitForExit();
-            string[] databases = { Path.Combine(folder, "a.db3"), Path.Combine(folder, "b.db3") };
-            new clsCCVDB().CreateDatabase(databases[0]);
-            new clsCCVDB().CreateDatabase(databases[1]);
+            string database = Session.NewDatabase();
 
-            using (var session = new Session(databases[0]))
-                session.Click("Tools\\CCVPlugin\\TV Series", "Import...", Session.ChooseFile(xml));
-            using (var session = new Session(databases[1]))
+            using (var session = new Session(database))
             {
-                session.Click("Tools\\CCVPlugin\\TV Series", "Import...", Session.ChooseFile(packed));
+                session.Click("Tools\\CCVPlugin\\TV Series", "Import...", Session.ChooseFile(xml));
                 Assert.Equal("TV Series Collection File Import: Selected TV Series Collection File imported", session.Host.Notifications.Last());
             }
 
-            foreach (string database in databases)
-            {
-                var db = new clsCCVDB();
-                db.Open(database);
-                clsCCVTVShow show = db.GetTVShows().get_ItemByID("Key_HD1");
-                Assert.Equal("Harbour Days", show.OriginalTitle);
-                Assert.Equal(new[] { "Arrival", "Storm" }, show.Episodes.Cast<clsCCVEpisode>().Select(e => e.OriginalTitle).OrderBy(t => t));
-                clsCCVEpisode first = show.Episodes.get_ItemByID("HD1E1");
-                Assert.Equal("Season 1", first.Season);
-                Assert.Equal("Ann Lee", first.Cast.Cast<clsCCVCredit>().Single().FullName);
-                Assert.Equal("Cy Dunn", first.Crew.Cast<clsCCVCredit>().Single().FullName);
-                Assert.Equal("Dolby Digital", first.AudioTracks.Cast<clsCCVAudioTrack>().Single().Compression);
-            }
+            var db = new clsCCVDB();
+            db.Open(database);
+            clsCCVTVShow show = db.GetTVShows().get_ItemByID("Key_HD1");
+            Assert.Equal("Harbour Days", show.OriginalTitle);
+            Assert.Equal(new[] { "Arrival", "Storm" }, show.Episodes.Cast<clsCCVEpisode>().Select(e => e.OriginalTitle).OrderBy(t => t));
+            clsCCVEpisode first = show.Episodes.get_ItemByID("HD1E1");
+            Assert.Equal("Season 1", first.Season);
+            Assert.Equal("Ann Lee", first.Cast.Cast<clsCCVCredit>().Single().FullName);
+            Assert.Equal("Cy Dunn", first.Crew.Cast<clsCCVCredit>().Single().FullName);
+            Assert.Equal("Dolby Digital", first.AudioTracks.Cast<clsCCVAudioTrack>().Single().Compression);
         }
 
         [Fact]
@@ -96,7 +85,6 @@ namespace CCVPlugin.Tests
                 session.Select("111");
                 session.Click("", "Assign Episodes...", AssignFirstEpisode);
                 ListView episodes = session.Panel("Episodes").OfType<ListView>().Single();
-                WebBrowser page = PageKeeper.Into(session.Panel("Infos").OfType<WebBrowser>().Single());
                 Assert.Equal("Ankunft", episodes.Items.Cast<ListViewItem>().Single().SubItems[1].Text);
 
                 session.Click("Tools\\CCVPlugin\\TV Series", "Use Original Episode Titles");

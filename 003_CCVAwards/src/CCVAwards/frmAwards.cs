@@ -54,8 +54,8 @@ namespace CCVAwards
             if (nodeInfo == null || nodeInfo == "") return;
             
             char[] Delimiters = new char[1] {'|'};
-            // Tags read "Kind|value", e.g. "Movie|12". Only Movie uses the part after the bar, and
-            // it must parse as an int.
+            // Tags read "Kind|value…", e.g. "Movie|12" or "Category|award|year|category". Movie
+            // and Category use the parts after the bar; a year part must parse as an int.
             string[] nodeContent = nodeInfo.Split(Delimiters);
 
             switch (nodeContent[0])
