@@ -32,6 +32,7 @@ namespace Host
             int.TryParse(person.GetAttribute("BirthYear"), out BirthYear);
         }
 
+        public XmlElement Element => mDVD;
         public string GetXML(bool IncludeAll) => mDVD.OuterXml;
         public string GetProfileID() => Value("ID");
         public string GetTitle() => Value("Title");

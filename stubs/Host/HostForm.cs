@@ -45,25 +45,43 @@ namespace Host
         {
             RegisterWindowFunctions(SetParentCallback, IsWindowVisibleCallback);
             mCollectionFile = Path.GetFullPath(collectionFile);
-            mCollection.Load(mCollectionFile);
             Text = "Collection - " + Path.GetFileName(mCollectionFile);
             Size = new Size(700, 500);
 
             mProfiles.Columns.Add("Title", 300);
             mProfiles.Columns.Add("Year", 60);
             mProfiles.Columns.Add("ID", 150);
-            foreach (XmlElement dvd in mCollection.SelectNodes("/Collection/DVD"))
-            {
-                var info = new DVDInfo(dvd);
-                var item = new ListViewItem(new[] { info.GetTitle(), info.GetProductionYear().ToString(), info.GetProfileID() }) { Tag = info };
-                mProfiles.Items.Add(item);
-            }
+            ReadCollection();
             mProfiles.ContextMenuStrip = mProfileMenu;
             mProfiles.SelectedIndexChanged += (sender, e) =>
             {
                 if (mProfiles.SelectedItems.Count > 0) SendEvent(400, mProfiles.SelectedItems[0].SubItems[2].Text);
             };
-            foreach (string menu in new[] { "File", "View", "Collection", "Tools" }) mMenu.Items.Add(menu);
+            foreach (string menu in new[] { "File", "View", "Collection", "Tools", "Cast", "Crew" }) mMenu.Items.Add(menu);
+            HostItem("File", "Reload Collection", ReloadCollection);
+            HostItem("File", "Back Up Collection", BackUpCollection);
+            HostItem("View", "Interface Color...", ChooseInterfaceColor);
+            HostItem("View", "Page Variables", ShowPageVariables);
+            HostItem("Tools", "Plug-in Options", () => SendEvent(101, null));
+            // The persons of the displayed profile; choosing one sends 430 (cast) or 431 (crew) with its index.
+            foreach (ToolStripMenuItem persons in mMenu.Items.OfType<ToolStripMenuItem>().Where(m => m.Text == "Cast" || m.Text == "Crew"))
+            {
+                persons.DropDownItems.Add("");
+                persons.DropDownOpening += (sender, e) =>
+                {
+                    persons.DropDownItems.Clear();
+                    bool cast = persons.Text == "Cast";
+                    XmlElement dvd = ((DVDInfo)GetDisplayedDVD())?.Element;
+                    XmlNodeList people = dvd?.SelectNodes(cast ? "Actors/Actor" : "Credits/Credit");
+                    for (int i = 0; i < (people?.Count ?? 0); i++)
+                    {
+                        var person = (XmlElement)people[i];
+                        int index = i;
+                        string name = string.Join(" ", new[] { "FirstName", "MiddleName", "LastName" }.Select(person.GetAttribute).Where(n => n != ""));
+                        persons.DropDownItems.Add(name, null, (s, a) => SendEvent(cast ? 430 : 431, index));
+                    }
+                };
+            }
 
             var status = new StatusStrip();
             status.Items.Add(mNotification);
@@ -72,7 +90,80 @@ namespace Host
             Controls.Add(mMenu);
             Controls.Add(status);
             MainMenuStrip = mMenu;
-            FormClosing += (sender, e) => mPlugin?.Unload();
+            FormClosing += (sender, e) =>
+            {
+                SendEvent(1, null);
+                mPlugin?.Unload();
+            };
+        }
+
+        private void HostItem(string path, string caption, Action action) => MenuItems(0, path).Add(caption, null, (sender, e) => action());
+
+        private IEnumerable<DVDInfo> Profiles() => mProfiles.Items.Cast<ListViewItem>().Select(i => (DVDInfo)i.Tag);
+
+        private void ReadCollection()
+        {
+            mCollection.Load(mCollectionFile);
+            mProfiles.Items.Clear();
+            foreach (XmlElement dvd in mCollection.SelectNodes("/Collection/DVD"))
+            {
+                var info = new DVDInfo(dvd);
+                mProfiles.Items.Add(new ListViewItem(new[] { info.GetTitle(), info.GetProductionYear().ToString(), info.GetProfileID() }) { Tag = info });
+            }
+        }
+
+        /// <summary>
+        /// Reads the collection file again after it was edited: 402 (profile changed) goes out for
+        /// each new or changed profile, 415 (profile deleted) for each one that is gone, then 206
+        /// (collection reloaded).
+        /// </summary>
+        private void ReloadCollection()
+        {
+            Dictionary<string, string> before = Profiles().ToDictionary(d => d.GetProfileID(), d => d.GetXML(true));
+            ReadCollection();
+            foreach (DVDInfo dvd in Profiles())
+            {
+                if (!before.TryGetValue(dvd.GetProfileID(), out string xml) || xml != dvd.GetXML(true)) SendEvent(402, dvd.GetProfileID());
+            }
+            foreach (string removed in before.Keys.Except(Profiles().Select(d => d.GetProfileID()))) SendEvent(415, removed);
+            SendEvent(206, null);
+        }
+
+        /// <summary>Copies the collection file beside it (.bak); plug-ins close their databases meanwhile (800, then 801, or 802 on failure).</summary>
+        private void BackUpCollection()
+        {
+            SendEvent(800, null);
+            try
+            {
+                File.Copy(mCollectionFile, mCollectionFile + ".bak", true);
+                SendEvent(801, null);
+                ShowNotification("Collection backed up to " + mCollectionFile + ".bak", "Back Up");
+            }
+            catch (Exception ex)
+            {
+                SendEvent(802, null);
+                ShowNotification(ex.Message, "Back Up");
+            }
+        }
+
+        /// <summary>The chosen colour becomes that of the host's lists and window (interface colours 0 and 2); then 700.</summary>
+        private void ChooseInterfaceColor()
+        {
+            var dialog = new ColorDialog { Color = mProfiles.BackColor };
+            if (dialog.ShowDialog(this) != DialogResult.OK) return;
+            mProfiles.BackColor = BackColor = dialog.Color;
+            SendEvent(700, null);
+        }
+
+        /// <summary>The script the host puts into the displayed profile's HTML page: the plug-in's function section, then its data section.</summary>
+        private void ShowPageVariables()
+        {
+            var plugin = (IDVDProfilerDataAwarePlugin)mPlugin;
+            var text = new TextBox { Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false, Dock = DockStyle.Fill,
+                Text = (plugin.GetHTMLForDPVarsFunctionSection() + "\n" + plugin.GetHTMLForDPVarsDataSection(GetDisplayedDVD(), null)).Replace("\r\n", "\n").Replace("\n", "\r\n") };
+            var window = new Form { Text = "Page Variables - " + GetDisplayedDVD()?.GetTitle(), Size = new Size(600, 400), Owner = this };
+            window.Controls.Add(text);
+            window.Show();
         }
 
         public void LoadPlugin(IDVDProfilerPlugin plugin)
@@ -101,10 +192,7 @@ namespace Host
             return items;
         }
 
-        private DVDInfo Profile(string profileID)
-        {
-            return mProfiles.Items.Cast<ListViewItem>().Select(i => (DVDInfo)i.Tag).FirstOrDefault(d => d.GetProfileID() == profileID);
-        }
+        private DVDInfo Profile(string profileID) => Profiles().FirstOrDefault(d => d.GetProfileID() == profileID);
 
         private static int SetParentOf(int child, int parent)
         {
@@ -162,7 +250,14 @@ namespace Host
         {
             if (!mMenuItems.TryGetValue(MenuToken, out ToolStripMenuItem item)) return;
             RemoveMenuItemFromToolbar(MenuToken, "");
+            // A submenu left empty goes too, up to the main menu's own entries.
+            ToolStripItem parent = item.OwnerItem;
             item.Owner?.Items.Remove(item);
+            while (parent is ToolStripMenuItem submenu && submenu.DropDownItems.Count == 0 && submenu.Owner != mMenu)
+            {
+                parent = submenu.OwnerItem;
+                submenu.Owner.Items.Remove(submenu);
+            }
             mMenuItems.Remove(MenuToken);
         }
 
@@ -218,7 +313,7 @@ namespace Host
         }
 
         /// <summary>Colour 0 is the colour of lists, the others that of the window, as 0xRRGGBB.</summary>
-        public int GetInterfaceColor(int ColorIndex) => (ColorIndex == 0 ? SystemColors.Window : SystemColors.Control).ToArgb() & 0xFFFFFF;
+        public int GetInterfaceColor(int ColorIndex) => (ColorIndex == 0 ? mProfiles.BackColor : BackColor).ToArgb() & 0xFFFFFF;
 
         public object GetCastHeadshot(string FirstName, string MiddleName, string LastName, int BirthYear) => Headshot("Cast", FirstName, MiddleName, LastName);
 
