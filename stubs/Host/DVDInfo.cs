@@ -32,7 +32,13 @@ namespace Host
             int.TryParse(person.GetAttribute("BirthYear"), out BirthYear);
         }
 
-        public XmlElement Element => mDVD;
+        /// <summary>"First Middle Last" of each cast (or crew) member, in the order of their indexes.</summary>
+        public string[] Names(bool cast) => Persons(cast ? "Actors/Actor" : "Credits/Credit").Select(person =>
+        {
+            Name(person, out string first, out string middle, out string last, out int _);
+            return string.Join(" ", new[] { first, middle, last }.Where(n => n != ""));
+        }).ToArray();
+
         public string GetXML(bool IncludeAll) => mDVD.OuterXml;
         public string GetProfileID() => Value("ID");
         public string GetTitle() => Value("Title");

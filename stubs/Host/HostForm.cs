@@ -71,14 +71,11 @@ namespace Host
                 {
                     persons.DropDownItems.Clear();
                     bool cast = persons.Text == "Cast";
-                    XmlElement dvd = ((DVDInfo)GetDisplayedDVD())?.Element;
-                    XmlNodeList people = dvd?.SelectNodes(cast ? "Actors/Actor" : "Credits/Credit");
-                    for (int i = 0; i < (people?.Count ?? 0); i++)
+                    string[] names = ((DVDInfo)GetDisplayedDVD())?.Names(cast) ?? new string[0];
+                    for (int i = 0; i < names.Length; i++)
                     {
-                        var person = (XmlElement)people[i];
                         int index = i;
-                        string name = string.Join(" ", new[] { "FirstName", "MiddleName", "LastName" }.Select(person.GetAttribute).Where(n => n != ""));
-                        persons.DropDownItems.Add(name, null, (s, a) => SendEvent(cast ? 430 : 431, index));
+                        persons.DropDownItems.Add(names[i], null, (s, a) => SendEvent(cast ? 430 : 431, index));
                     }
                 };
             }
@@ -159,9 +156,10 @@ namespace Host
         private void ShowPageVariables()
         {
             var plugin = (IDVDProfilerDataAwarePlugin)mPlugin;
+            IDVDInfo dvd = GetDisplayedDVD();
             var text = new TextBox { Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false, Dock = DockStyle.Fill,
-                Text = (plugin.GetHTMLForDPVarsFunctionSection() + "\n" + plugin.GetHTMLForDPVarsDataSection(GetDisplayedDVD(), null)).Replace("\r\n", "\n").Replace("\n", "\r\n") };
-            var window = new Form { Text = "Page Variables - " + GetDisplayedDVD()?.GetTitle(), Size = new Size(600, 400), Owner = this };
+                Text = (plugin.GetHTMLForDPVarsFunctionSection() + "\n" + plugin.GetHTMLForDPVarsDataSection(dvd, null)).Replace("\r\n", "\n").Replace("\n", "\r\n") };
+            var window = new Form { Text = "Page Variables - " + dvd?.GetTitle(), Size = new Size(600, 400), Owner = this };
             window.Controls.Add(text);
             window.Show();
         }
