@@ -65,6 +65,12 @@ namespace CCVPlugin.Tests
                 session.Select("111");
                 Assert.NotEmpty(session.Panel("Awards").OfType<TreeView>().Single().Nodes);
 
+                session.Host.SendEvent(206, null);
+                session.Click("View\\Windows", "Awards");
+                session.Select("222");
+                session.Select("111");
+                Assert.NotEmpty(session.Panel("Awards").OfType<TreeView>().Single().Nodes);
+
                 session.Host.SendEvent(1, null);
                 Assert.DoesNotContain(session.Host.OwnedForms, w => w.Text == "Awards");
             }

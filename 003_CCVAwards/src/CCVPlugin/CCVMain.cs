@@ -614,10 +614,12 @@ namespace CCVPlugin
 		/// <summary>
 		/// The order matters. The database must be opened before the panels are created and the
 		/// menus are re-registered, so that their titles and labels are translated. Each call
-		/// creates new host windows and forms and replaces the earlier references.
+		/// first closes the database and the host windows of the call before (event 1), then
+		/// creates new ones.
 		/// </summary>
 		private void ReloadCCV()
 		{
+			HandleEvent(1, null);
 			mCCVDB = new clsCCVDB();
 			mTools.CCVDB = mCCVDB;
 			DatabasePath = Properties.Settings.Default.DatabasePath;
