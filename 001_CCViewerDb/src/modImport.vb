@@ -1572,17 +1572,17 @@ Module modImport
       mDB.GetTVShows.AddTVShow(CurrentSeries)
     End If
     If CurrentSeries.Locks.Contains("Entire") Then Return
+    tmpNode = SeriesXML.SelectSingleNode("IsConcluded")
+    If Not tmpNode Is Nothing Then
+      CurrentSeries.IsConcluded = tmpNode.InnerText
+    End If
+
     If Not CurrentSeries.Locks.Contains("Title") Then
       CurrentSeries.Title = sTitle
       CurrentSeries.OriginalTitle = SeriesName
       CurrentSeries.SortTitle = sSortTitle
       CurrentSeries.OriginalSortTitle = sOriginalSortTitle
       mDB.SaveToDB(CurrentSeries)
-    End If
-
-    tmpNode = SeriesXML.SelectSingleNode("IsConcluded")
-    If Not tmpNode Is Nothing Then
-      CurrentSeries.IsConcluded = tmpNode.InnerText
     End If
 
     Dim nSeasons As XmlNode

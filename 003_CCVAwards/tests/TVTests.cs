@@ -65,6 +65,7 @@ namespace CCVPlugin.Tests
             db.Open(database);
             clsCCVTVShow show = db.GetTVShows().get_ItemByID("Key_HD1");
             Assert.Equal("Harbour Days", show.OriginalTitle);
+            Assert.True(show.IsConcluded);
             Assert.Equal(new[] { "Arrival", "Storm" }, show.Episodes.Cast<clsCCVEpisode>().Select(e => e.OriginalTitle).OrderBy(t => t));
             clsCCVEpisode first = show.Episodes.get_ItemByID("HD1E1");
             Assert.Equal("Season 1", first.Season);
