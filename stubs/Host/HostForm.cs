@@ -152,14 +152,15 @@ namespace Host
             SendEvent(700, null);
         }
 
-        /// <summary>The script the host puts into the displayed profile's HTML page: the plug-in's function section, then its data section.</summary>
+        /// <summary>The script the host puts into the displayed profile's HTML page: the plug-in's function section, then its data section; nothing while no profile is displayed.</summary>
         private void ShowPageVariables()
         {
             var plugin = (IDVDProfilerDataAwarePlugin)mPlugin;
             IDVDInfo dvd = GetDisplayedDVD();
+            if (dvd == null) return;
             var text = new TextBox { Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false, Dock = DockStyle.Fill,
                 Text = (plugin.GetHTMLForDPVarsFunctionSection() + "\n" + plugin.GetHTMLForDPVarsDataSection(dvd, null)).Replace("\r\n", "\n").Replace("\n", "\r\n") };
-            var window = new Form { Text = "Page Variables - " + dvd?.GetTitle(), Size = new Size(600, 400), Owner = this };
+            var window = new Form { Text = "Page Variables - " + dvd.GetTitle(), Size = new Size(600, 400), Owner = this };
             window.Controls.Add(text);
             window.Show();
         }
