@@ -224,7 +224,7 @@ Module Globals
     "Foley Editor=Sound|" &
     "Footsteps Editor=Sound|" &
     "Supervising Sound Effects Editor=Sound|" &
-    "Sound Effects Edtior=Sound|" &
+    "Sound Effects Editor=Sound|" &
     "Sound Design=Sound|" &
     "Sound Designer=Sound|" &
     "Sound Re-Recording Mixer=Sound|" &

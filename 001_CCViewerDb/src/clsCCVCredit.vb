@@ -315,6 +315,8 @@ lblMiddle:
                 Or InStr(1, strNext, "(") Then
                     lngEnd = lngEnd - 1
                     strLast = strarrNames(lngEnd) & " " & strLast
+                    ' A title took that word into the first name: there it is left out again.
+                    If lngEnd < lngStart Then strFirst = strarrNames(0)
                 End If
 
                 ' lngEnd now points at the rightmost word not yet placed in the last name.

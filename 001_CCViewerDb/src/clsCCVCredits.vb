@@ -95,13 +95,13 @@ Public Class clsCCVCredits
                             strLastTeam = ""
                     End Select
 
-                    ' Clearing the role changes the stored credit, not just the output. A later
-                    ' export sees the empty role.
+                    ' The role is cleared for the output only and put back afterwards.
                     If Not strLastTeam = "" And strCurrentTeam = strLastTeam Then
                         oCredit.Role = ""
                     End If
 
                     oCredit.WriteXML(XMLWriter, ExportType, True, OnlyAsCredited)
+                    oCredit.Role = strCurrentTeam
                 Next
                 XMLWriter.WriteEndElement()
             Else

@@ -298,8 +298,9 @@ Partial Public Class clsCCVDB
 
         dbl = New JRO.JetEngine
         Try
-            ' Jet compacts into a separate file and never in place. Engine Type=5 writes the copy
-            ' in Jet 4.0 format.
+            ' Jet compacts into a separate file and never in place, nor over an existing one, such
+            ' as a copy left by an earlier failure. Engine Type=5 writes the copy in Jet 4.0 format.
+            System.IO.File.Delete(DataFileCompact)
             dbl.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DataFileCompact & ";Jet OLEDB:Engine Type=5")
             ' The compacted file overwrites the original only after compaction succeeded. If the
             ' copy fails, the original is kept and the _compacted file is left on disk.

@@ -216,12 +216,12 @@ Partial Public Class clsCCVDB
             End If
             If TypeOf ctl Is DataGridView Then
                 For Each column As DataGridViewColumn In DirectCast(ctl, DataGridView).Columns
-                    column.HeaderText = GetString(column.HeaderText)
+                    column.HeaderText = If(Reverse, GetRevString(column.HeaderText, True), GetString(column.HeaderText))
                 Next
             End If
             If TypeOf ctl Is ListView Then
                 For Each column As ColumnHeader In DirectCast(ctl, ListView).Columns
-                    column.Text = GetString(column.Text)
+                    column.Text = If(Reverse, GetRevString(column.Text, True), GetString(column.Text))
                 Next
             End If
             TranslateControls(ctl.Controls, Reverse)
@@ -523,10 +523,7 @@ Partial Public Class clsCCVDB
             CreateCommand("UPDATE Retailers SET IsActive = true")
         End If
 
-        ' This block is keyed to DbSchema, not a fixed number, so it runs for every database
-        ' stored below the current DbSchema. Raising DbSchema makes it run again for databases
-        ' already at 98.
-        If Schema < DbSchema Then
+        If Schema < 98 Then
             CreateCommand("ALTER TABLE TVSeries ADD COLUMN IsConcluded yesno")
         End If
 

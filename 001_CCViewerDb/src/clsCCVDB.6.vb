@@ -39,10 +39,10 @@ Partial Public Class clsCCVDB
         Close()
         If FilePath = "MyMovies" Then
             DBType = "MyMovies"
-            ' Registry.GetValue returns Nothing only when the key is missing. A missing value
-            ' gives the "" default instead.
+            ' Registry.GetValue returns Nothing when the key is missing and the "" default when
+            ' the value is; both mean there is no server.
             mDatabasePath = CStr(Registry.GetValue("HKEY_LOCAL_MACHINE\Software\My Movies", "Server", ""))
-            If mDatabasePath Is Nothing Then
+            If mDatabasePath = "" Then
                 Return False
             End If
         Else
@@ -264,7 +264,10 @@ Partial Public Class clsCCVDB
             Dim CoverPath As String = Profile.GetFrontCoverPath
             ' Profiles without a cover file are skipped and do not count toward MaxItems.
             If File.Exists(CoverPath) = False Then Continue For
-            Dim Img As Bitmap = New Bitmap(ResizeImage(Image.FromFile(CoverPath), CoverWidth))
+            Dim Img As Bitmap
+            Using Cover As Image = Image.FromFile(CoverPath), Resized As Image = ResizeImage(Cover, CoverWidth)
+                Img = New Bitmap(Resized)
+            End Using
             If Img.Height > Height Then
                 Height = Img.Height
             End If
@@ -299,6 +302,10 @@ Partial Public Class clsCCVDB
             Case Else
                 Bitmap.Save(TargetFilePath, ImageFormat.Bmp)
         End Select
+        For Each Img In ImageList
+            Img.Dispose()
+        Next
+        Bitmap.Dispose()
         Return True
     End Function
 
@@ -311,10 +318,10 @@ Partial Public Class clsCCVDB
             Return False
         End If
         Try
-            Dim SrcImage As Image = Image.FromFile(SrcPath)
-            Dim DstImage As Image = ResizeImage(SrcImage, Width)
-            ' The output is always JPEG, whatever DestPath's extension.
-            DstImage.Save(DestPath, ImageFormat.Jpeg)
+            Using SrcImage As Image = Image.FromFile(SrcPath), DstImage As Image = ResizeImage(SrcImage, Width)
+                ' The output is always JPEG, whatever DestPath's extension.
+                DstImage.Save(DestPath, ImageFormat.Jpeg)
+            End Using
             Return True
         Catch ex As Exception
             Return False
@@ -328,11 +335,12 @@ Partial Public Class clsCCVDB
         ' A 24 bit format drops any transparency in the source.
         Dim DstImage As Image = New Bitmap(Width, Height, Imaging.PixelFormat.Format24bppRgb)
         Dim DrawArea = New Rectangle(0, 0, Width, Height)
-        Dim Graphics As Graphics = Graphics.FromImage(DstImage)
-        Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
-        Graphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
-        Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-        Graphics.DrawImage(SrcImage, DrawArea)
+        Using Graphics As Graphics = Graphics.FromImage(DstImage)
+            Graphics.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
+            Graphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+            Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+            Graphics.DrawImage(SrcImage, DrawArea)
+        End Using
         Return DstImage
     End Function
 

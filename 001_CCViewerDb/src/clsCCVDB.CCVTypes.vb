@@ -41,7 +41,7 @@ Partial Public Class clsCCVDB
         If DT.Rows.Count <> 0 Then
             CommonName = DT.Rows(0).Item("CommonName").ToString
             DT = mDB.OpenRecordSet("SELECT AliasName, CommonName FROM Alias WHERE (AliasName = '" & ReplaceApos(AliasName) & "' OR CommonName = '" & ReplaceApos(AliasName) & "') AND BirthYear = " & BirthYear)
-            If DT.Rows.Count = 0 Then
+            If DT.Rows.Count = 0 And Not mCrosslinks.ContainsKey(LCase(AliasName) & "|" & BirthYear) Then
                 mDB.ExecuteSQL("INSERT INTO Alias (AliasName, CommonName, BirthYear, Comment) VALUES ('" & ReplaceApos(AliasName) & "', '" & ReplaceApos(CommonName) & "', " & BirthYear & ", '" & ReplaceApos(Comment) & "')")
                 mDB.RaiseEventSubInfo(AliasName & " -> " & CommonName)
                 ' Crosslink keys are the lower-cased alias, a bar and the birth year, for example

@@ -12,20 +12,20 @@ Partial Public Class clsCCVDB
     Private Const SAFE_UNTRUSTED_CALLER As Integer = &H1
     Private Const SAFE_UNTRUSTED_DATA As Integer = &H2
     ''' <summary>
-    ''' Both options are reported as supported and enabled for every interface id, with 0 (S_OK)
-    ''' as the result.
+    ''' Both options are reported as supported, and neither is enabled: the database is not safe
+    ''' for scripting or for untrusted data.
     ''' </summary>
     Public Function GetInterfaceSafetyOptions(ByRef iid As System.Guid, ByRef pdwSupportedOptions As Integer, ByRef pdwEnabledOptions As Integer) As Integer Implements IObjectSafety.GetInterfaceSafetyOptions
         pdwSupportedOptions = SAFE_UNTRUSTED_DATA Or SAFE_UNTRUSTED_CALLER
-        pdwEnabledOptions = SAFE_UNTRUSTED_DATA Or SAFE_UNTRUSTED_CALLER
+        pdwEnabledOptions = 0
         Return (0)
     End Function
 
     ''' <summary>
-    ''' The requested mask is ignored and 0 (S_OK) is returned.
+    ''' A request to enable either option fails with E_FAIL; one that enables nothing succeeds.
     ''' </summary>
     Public Function SetInterfaceSafetyOptions(ByRef iid As System.Guid, ByVal dwOptionSetMask As Integer, ByVal dwEnabledOptions As Integer) As Integer Implements IObjectSafety.SetInterfaceSafetyOptions
-        Return (0)
+        Return If((dwOptionSetMask And dwEnabledOptions) = 0, 0, &H80004005)
     End Function
 
     Function GetVersion() As String

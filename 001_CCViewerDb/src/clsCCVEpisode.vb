@@ -597,6 +597,7 @@ Public Class clsCCVEpisode
                         inf = New clsCCVInfo
                         inf.Name = infrow("InfoName").ToString
                         inf.Value = infrow("InfoValue").ToString
+                        Me.mMetaInfos.AddInfo(inf)
                     Next
                 End If
             End If
@@ -706,7 +707,9 @@ Public Class clsCCVEpisode
         End If
 
         If ExportType = clsCCVDB.CCVExportType.Viewer Then
-            WriteXMLElement(XMLWriter, "SeriesID", Season, False)
+            WriteXMLElement(XMLWriter, "SeriesID", SeriesID, False)
+            ' An episode of an unknown series gets no series titles.
+            If Series Is Nothing Then Series = New clsCCVTVShow
             WriteXMLElement(XMLWriter, "SeriesTitle", Series.Title, True)
             WriteXMLElement(XMLWriter, "SeriesSortTitle", Series.SortTitle, True)
             WriteXMLElement(XMLWriter, "SeriesOriginalTitle", Series.OriginalTitle, True)

@@ -142,13 +142,14 @@ Public Class clsCCVEpisodes
             XMLWriter.WriteStartElement("Seasons")
             Dim CurrentSeason As String
             CurrentSeason = ""
-            ' A new Season element starts whenever the Season string differs from the previous
-            ' episode's. Call SortEpisodes first, or one season can be split into several groups.
+            Dim GroupOpen As Boolean = False
+            ' A new Season element starts with the first episode and whenever the Season string
+            ' differs from the previous episode's, an empty one too. Call SortEpisodes first, or
+            ' one season can be split into several groups.
             For Each episode As clsCCVEpisode In List
-                If episode.Season <> CurrentSeason Then
-                    ' An empty CurrentSeason means no group is open. Otherwise this closes the
-                    ' previous Episodes element, then its Season.
-                    If CurrentSeason <> "" Then
+                If episode.Season <> CurrentSeason Or Not GroupOpen Then
+                    ' An open group is closed first: its Episodes element, then its Season.
+                    If GroupOpen Then
                         XMLWriter.WriteEndElement()
                         XMLWriter.WriteEndElement()
                     End If
@@ -171,11 +172,12 @@ Public Class clsCCVEpisodes
                         XMLWriter.WriteElementString("SeasonName", CurrentSeason)
                     End If
                     XMLWriter.WriteStartElement("Episodes")
+                    GroupOpen = True
                 End If
                 episode.WriteXML(XMLWriter, ExportType, IncludePersonalInfo)
             Next
             ' Closes the last open group. An empty list yields an empty Seasons element.
-            If CurrentSeason <> "" Then
+            If GroupOpen Then
                 XMLWriter.WriteEndElement()
                 XMLWriter.WriteEndElement()
             End If

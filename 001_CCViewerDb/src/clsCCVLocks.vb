@@ -122,7 +122,6 @@ Public Class clsCCVLocks
         objList.Add("WishListPriority")
         objList.Add("Locality")
         objList.Add("Regions")
-        objList.Add("LoanInfo")
         objList.Add("Covers")
         objList.Add("CustomTitle")
         objList.Add("CustomSortTitle")

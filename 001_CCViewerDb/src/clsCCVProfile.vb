@@ -304,6 +304,7 @@ Partial Public Class clsCCVProfile
         If Not Int64.TryParse(vProductCode, vNumber) Then
 
             'Failed to parse a number
+            vIsValid = False
 
         Else
 

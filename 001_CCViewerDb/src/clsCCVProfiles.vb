@@ -164,11 +164,13 @@ Public Class clsCCVProfiles
 
 		For Each dr As DataRow In tabCredits.Rows
 			If dr.Item("ProfileID").ToString <> ProfileID Then
-				ProfileID = dr.Item("ProfileID").ToString
-				ProfileToFill = mDB.GetProfiles.ItemByID(ProfileID)
+				' ProfileID is set only after the lookup succeeds, so every row of a profile not in
+				' the collection repeats the lookup and is skipped.
+				ProfileToFill = mDB.GetProfiles.ItemByID(dr.Item("ProfileID").ToString)
 				If ProfileToFill Is Nothing Then
 					Continue For
 				Else
+					ProfileID = dr.Item("ProfileID").ToString
 					' The profile's existing Cast and Crew are replaced, not merged, on the first
 					' row for that profile.
 					ProfileToFill.Cast = New clsCCVCredits(True)
@@ -211,11 +213,13 @@ Public Class clsCCVProfiles
 
 		For Each dr As DataRow In tabEvents.Rows
 			If dr.Item("ProfileID").ToString <> ProfileID Then
-				ProfileID = dr.Item("ProfileID").ToString
-				ProfileToFill = mDB.GetProfiles.ItemByID(ProfileID)
+				' ProfileID is set only after the lookup succeeds, so every row of a profile not in
+				' the collection repeats the lookup and is skipped.
+				ProfileToFill = mDB.GetProfiles.ItemByID(dr.Item("ProfileID").ToString)
 				If ProfileToFill Is Nothing Then
 					Continue For
 				Else
+					ProfileID = dr.Item("ProfileID").ToString
 					ProfileToFill.Events = New clsCCVEvents
 					CCVEvents = ProfileToFill.Events
 				End If
@@ -242,11 +246,13 @@ Public Class clsCCVProfiles
 
 		For Each dr As DataRow In tabDiscs.Rows
 			If dr.Item("ProfileID").ToString <> ProfileID Then
-				ProfileID = dr.Item("ProfileID").ToString
-				ProfileToFill = mDB.GetProfiles.ItemByID(ProfileID)
+				' ProfileID is set only after the lookup succeeds, so every row of a profile not in
+				' the collection repeats the lookup and is skipped.
+				ProfileToFill = mDB.GetProfiles.ItemByID(dr.Item("ProfileID").ToString)
 				If ProfileToFill Is Nothing Then
 					Continue For
 				Else
+					ProfileID = dr.Item("ProfileID").ToString
 					ProfileToFill.Discs = New clsCCVDiscs
 					CCVDiscs = ProfileToFill.Discs
 				End If

@@ -257,7 +257,7 @@ Module modExport
                         ' Boolean fields are written only when true. False and null are left out,
                         ' so an importer must treat a missing field as false. Numbers equal to 0,
                         ' the 1899-12-30 date and empty strings are left out in the same way.
-                        If R(iField).ToString <> "" And (R(iField) = True Or R(iField) = 1) Then
+                        If R(iField).ToString <> "" AndAlso (R(iField) = True Or R(iField) = 1) Then
                             XMLWriter.WriteStartElement("Field")
                             XMLWriter.WriteAttributeString("Name", Col.ColumnName)
                             ' The Type attribute values 1, 7, 4, 8 and 10 are part of the exported
@@ -820,7 +820,8 @@ Module modExport
             Case ".7z", ".zip"
 
                 ' TempFolder is joined by plain concatenation, so it must end with a path
-                ' separator.
+                ' separator. It may not exist yet.
+                Directory.CreateDirectory(TempFolder)
                 Return TempFolder & Path.GetFileNameWithoutExtension(FilePath) & ".xml"
 
             Case Else

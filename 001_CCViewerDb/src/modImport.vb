@@ -41,7 +41,7 @@ Module modImport
         aXML.WhitespaceHandling = WhitespaceHandling.None
         aXML.MoveToContent()
 
-        aXML.Read()
+        If aXML.Name = "Collection" Then aXML.Read()
 
         Do Until aXML.EOF
           If aXML.Name = "DVD" Then
@@ -604,7 +604,7 @@ Module modImport
       For Each tempNode In tmpNode.ChildNodes
         If Not tempNode.Name = "" Then tmpNodes.Add(tempNode.Name)
       Next
-      CurrentProfile.MetaInfos.AddOrUpdateInfo("Exlusions", Join(tmpNodes.ToArray, ", "))
+      CurrentProfile.MetaInfos.AddOrUpdateInfo("Exclusions", Join(tmpNodes.ToArray, ", "))
     End If
 
     tmpNode = ProfileXML.SelectSingleNode("MediaBanners")
@@ -668,10 +668,9 @@ Module modImport
         Dim strPrice As String = tmpNode.InnerText
         If strPrice = "" Then strPrice = "0"
         tmpPurchaseInfo.Price = Double.Parse(strPrice, Globalization.NumberFormatInfo.InvariantInfo)
-
-        tmpPurchaseInfo.PurchaseDate = Date.Parse(PurchaseDate)
-        tmpPurchaseInfo.PurchasePlace = mDB.Retailers.Item(PurchasePlace)
       End If
+      tmpPurchaseInfo.PurchaseDate = Date.Parse(PurchaseDate)
+      tmpPurchaseInfo.PurchasePlace = mDB.Retailers.Item(PurchasePlace)
       CurrentProfile.PurchaseInfo = tmpPurchaseInfo
     End If
 
@@ -822,7 +821,7 @@ Module modImport
     Dim regEx As Regex
     Dim regEx_Results As Match
     strAlias = Name
-    regEx = New Regex("(sir|lady|madame|capt\.|lt\.|captain|mr\.|miss|mrs\.|ms\.|mr|mrs|dr\.|ssgt\.|dr|corporal|constable|sergeant|reverend|professor|prof\.|dame|inspector|senator|sen\.) (.+)")
+    regEx = New Regex("^(sir|lady|madame|capt\.|lt\.|captain|mr\.|miss|mrs\.|ms\.|mr|mrs|dr\.|ssgt\.|dr|corporal|constable|sergeant|reverend|professor|prof\.|dame|inspector|senator|sen\.) (.+)", RegexOptions.IgnoreCase)
     regEx_Results = regEx.Match(strAlias)
     If regEx_Results.Success Then
       strAlias = regEx_Results.Groups(2).Value
@@ -1100,8 +1099,10 @@ Module modImport
         mDB.ReloadDatabase()
         mDB.RaiseEventSetProgress(100)
       Catch exXML As XmlException
+        If mDB.Type = ".db3" Then mDB.ExecuteSQL("rollback")
         mDB.RaiseEventErrorMessage(exXML.Message, "Line: {0} - Position: {1}", exXML.LineNumber, exXML.LinePosition)
       Catch ex As Exception
+        If mDB.Type = ".db3" Then mDB.ExecuteSQL("rollback")
         mDB.RaiseEventErrorMessage(ex.Message, "")
       Finally
         aXML.Close()
@@ -1898,7 +1899,7 @@ Module modImport
       Dim linenr As Integer = 0
       Dim l As String
       Dim AwardName As String = ""
-      Dim sr As New StreamReader(FilePath, Encoding.Default)
+      Using sr As New StreamReader(FilePath, Encoding.Default)
       Dim AwardGrp As New clsCCVAwards
       While Not sr.EndOfStream
         linenr += 1
@@ -1943,7 +1944,7 @@ Module modImport
         End If
       End While
       If AwardGrp.Count > 0 Then mDB.SaveToDB(AwardGrp, AwardName)
-      sr.Close()
+      End Using
     End If
   End Sub
 
@@ -2103,12 +2104,13 @@ L0:
     Dim l As String = ""
     Dim strMode As String = ""
     Dim strIMDbData As String
+    Dim sr As StreamReader = Nothing
 
     Try
       Dim linestart As Long = 0
       l = ""
       FilePath = Extract7z(FilePath)
-      Dim sr As New StreamReader(FilePath, Encoding.Default)
+      sr = New StreamReader(FilePath, Encoding.Default)
 
       l = sr.ReadLine()
       linenr += 1
@@ -2130,6 +2132,8 @@ L0:
       If InStr(1, l, "aka-names.list") Then strMode = "IMDbAKANames"
       If strMode = "" Then
         mDB.RaiseEventErrorMessage("Data cannot be imported!")
+        sr.Close()
+        Cleanup7z(FilePath)
         Exit Sub
       End If
       Dim fInfo As New IO.FileInfo(FilePath)
@@ -2238,6 +2242,8 @@ L0:
       If Not strMode = "IMDbAKANames" Then mDB.RaiseEventInfo("Imported IMDb data for {0} profiles!", profilecounter)
       Cleanup7z(FilePath)
     Catch ex As Exception
+      If sr IsNot Nothing Then sr.Close()
+      Cleanup7z(FilePath)
       mDB.RaiseEventError(ex, "An error occured in line {0}", linenr)
       mDB.RaiseEventSetProgress(100)
     End Try
@@ -2279,10 +2285,11 @@ L0:
 
       If mDB.Type = ".db3" Then mDB.ExecuteSQL("begin")
 
+      xmlMM.Close()
       xmlMM = New XmlTextReader(FilePath)
       xmlMM.WhitespaceHandling = WhitespaceHandling.None
       xmlMM.MoveToContent()
-      xmlMM.Read()
+      If xmlMM.Name = "Titles" Then xmlMM.Read()
       Do Until xmlMM.EOF
         If xmlMM.Name = "Title" Then
           ImportSingleMyMoviesXML_intern(xmlMM.ReadOuterXml)
@@ -2417,7 +2424,7 @@ L0:
       MMExtras = GetNodeValue(titleNode, "ExtraFeatures", "")
 
       CurrentProfile.Features.Clear()
-      For Each MMExtra In MMExtras.Split(vbCrLf.ToCharArray)
+      For Each MMExtra In MMExtras.Split(vbCrLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         MMExtra = MMExtra.Trim()
 
         If MMExtra.ToLower.Contains("interview") Then MMExtra = "Interviews"
@@ -2660,6 +2667,7 @@ L0:
 
         SevenZipFile = New SevenZipExtractor(FilePath)
         SevenZipFile.ExtractArchive(TempFolder)
+        SevenZipFile.Dispose()
 
         Dim strTmp As String = TempFolder & Path.GetFileNameWithoutExtension(FilePath)
         If Path.GetExtension(FilePath).ToLower = ".7z" Or Path.GetExtension(FilePath).ToLower = ".zip" Then strTmp &= ".xml"

@@ -6,7 +6,8 @@ Public Class DataTests
         "<Cast><CastMember><Name>Ann Lee</Name><Role>Mara</Role><BirthYear>1960</BirthYear></CastMember></Cast></Episode>" &
         "</Episodes></Season></Seasons></Series><Series><SeriesID>CS2</SeriesID><LanguageID></LanguageID><OriginalTitle>Cold Shore</OriginalTitle>" &
         "<Seasons><Season><SeasonName>Season 1</SeasonName><Episodes><Episode><EpisodeID>CS2E1</EpisodeID><EpisodeNumber>1</EpisodeNumber>" &
-        "<OriginalTitle>Ice</OriginalTitle></Episode></Episodes></Season></Seasons></Series></CCVTVCollection>"
+        "<OriginalTitle>Ice</OriginalTitle></Episode></Episodes></Season><Season><SeasonName></SeasonName><Episodes><Episode><EpisodeID>CS2E0</EpisodeID>" &
+        "<EpisodeNumber>1</EpisodeNumber><OriginalTitle>Pilot</OriginalTitle></Episode></Episodes></Season></Seasons></Series></CCVTVCollection>"
 
     Private Shared Function Shows(ByVal db As clsCCVDB) As String()
         Return db.GetTVShows().Cast(Of clsCCVTVShow)().Select(Function(s) s.OriginalTitle).OrderBy(Function(t) t).ToArray()
@@ -17,6 +18,8 @@ Public Class DataTests
         Dim source = NewDatabase()
         source.ImportTVData(WriteFile(".xml", Series))
         Dim all As String = TempFile(".xml"), chosen As String = TempFile(".7z"), android As String = TempFile(".xml")
+        Dim tempFolder As String = Path.Combine(Path.GetTempPath(), "CCViewer3")
+        If Directory.Exists(tempFolder) Then Directory.Delete(tempFolder, True)
         source.ExportTVCollection(all, True)
         source.ExportTVCollection(chosen, New List(Of String) From {"Key_CS2"}, False)
         source.ExportTVCollectionForAndroid(android)
@@ -28,7 +31,24 @@ Public Class DataTests
         Dim one = NewDatabase()
         one.ImportTVData(chosen)
         Assert.Equal({"Cold Shore"}, Shows(one))
+        Assert.Equal({"CS2E0", "CS2E1"}, one.GetTVShows().ItemByID("Key_CS2").Episodes.Cast(Of clsCCVEpisode)().Select(Function(e) e.EpisodeID).OrderBy(Function(i) i))
         Assert.Contains("Arrival", IO.File.ReadAllText(android))
+        Assert.All(XDocument.Load(android).Descendants("Episode"), Sub(e) Assert.Equal("Season", e.Parent.Parent.Name.LocalName))
+
+        Dim infos As New clsCCVInfos
+        infos.AddOrUpdateInfo("Source", "Broadcast")
+        one.SaveToDB(infos, "CS2E1", True)
+        Dim ice As clsCCVEpisode = one.GetTVShows().ItemByID("Key_CS2").Episodes.ItemByID("CS2E1")
+        Assert.Equal("Broadcast", ice.MetaInfos.InfoValueByName("Source"))
+        Dim viewer As New IO.StringWriter
+        Using writer As New Xml.XmlTextWriter(viewer)
+            writer.WriteStartElement("Export")
+            ice.WriteXML(writer, clsCCVDB.CCVExportType.Viewer, False)
+            Dim orphan As New clsCCVEpisode("XX1E1") With {.SeriesID = "Key_XX1", .Season = "Season 1"}
+            orphan.WriteXML(writer, clsCCVDB.CCVExportType.Viewer, False)
+            writer.WriteEndElement()
+        End Using
+        Assert.Equal({"Key_CS2", "Key_XX1"}, XElement.Parse(viewer.ToString()).Descendants("SeriesID").Select(Function(e) e.Value))
     End Sub
 
     <Fact>
@@ -36,6 +56,7 @@ Public Class DataTests
         Dim source = NewDatabase()
         source.ImportProfiler3XML(WriteFile(".xml", Collection().Replace("<Region>1</Region>", "<Region>0</Region>")))
         source.AddAlias("Ann Lee", "Annie Lee", 0)
+        source.ExecuteSQL("UPDATE CastCrew SET IsVoice = NULL")
         Dim tables As String = TempFile(".xml")
         source.ExportDatabaseTables(tables, False, False)
         Dim backup As String = TempFile(".7z")
@@ -46,6 +67,8 @@ Public Class DataTests
         Assert.Equal({"Moon Road", "Sun Lane"}, Titles(copy))
         Assert.Equal("Ann Lee", copy.GetCommonName("Annie Lee", "0"))
         Assert.Equal(1, New clsCCVProfile("Key_111").Regions.Count)
+        copy.ImportTables(WriteFile(".xml", "<Tables><Table Name=""Profiles""><TableRow>"))
+        Assert.Equal(2, copy.OpenRecordSet("SELECT * FROM Profiles").Rows.Count)
         Dim listing As New ProcessStartInfo("7z", "l """ & backup & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Assert.Contains(Path.GetFileName(source.DatabasePath), Process.Start(listing).StandardOutput.ReadToEnd())
     End Sub
@@ -74,6 +97,7 @@ Public Class DataTests
         db.ImportAliases(WriteFile(".xml", "<Aliases><Common Name=""Ann Lee"" BirthYear=""0""><Alias Name=""Annie Lee"" Comment=""stage name""/></Common></Aliases>"))
         db.ImportAliases(WriteFile(".txt", "A. Lee;Ann Lee;initial" & vbNewLine))
         db.AddAlias("Ann Lee", "Ann L.", 0)
+        db.AddAlias("Annie Lee", "ANN L.", 0)
 
         For Each name As String In {"Annie Lee", "A. Lee", "Ann L."}
             Assert.Equal("Ann Lee", db.GetCommonName(name, "0"))
@@ -84,6 +108,7 @@ Public Class DataTests
         Dim copy = NewDatabase()
         copy.ImportAliases(exported)
         Assert.Equal("Ann Lee", copy.GetCommonName("A. Lee", "0"))
+        Assert.Equal(0, copy.OpenRecordSet("SELECT * FROM Alias WHERE AliasName = 'ANN L.'").Rows.Count)
     End Sub
 
     <Fact>

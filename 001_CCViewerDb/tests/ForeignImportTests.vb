@@ -24,6 +24,10 @@ Public Class ForeignImportTests
         Assert.Equal("Director", moon.Crew.Cast(Of clsCCVCredit)().Single().Role)
         Assert.Equal("DTS", moon.AudioTracks.Cast(Of clsCCVAudioTrack)().Single().Compression)
         Assert.Equal("tt1234567", moon.AdditionalInfos.InfoValueByName("IMDb", ""))
+
+        Dim lone = NewDatabase()
+        lone.ImportMyMoviesXML(WriteFile(".xml", moonRoad))
+        Assert.Equal({"Moon Road"}, Titles(lone))
     End Sub
 
     <Fact>

@@ -128,4 +128,13 @@ Public Class MoreDataTests
         Assert.Empty(db.GetAppearances("Ann Lee", 1960, True, True, False, True, True, False, False))
     End Sub
 
+    <Fact>
+    Public Sub TheDatabaseIsNotMarkedSafeForScripting()
+        Dim safety As IObjectSafety = NewDatabase()
+        Dim supported, enabled As Integer
+        Assert.Equal(0, safety.GetInterfaceSafetyOptions(Guid.Empty, supported, enabled))
+        Assert.Equal(0, enabled)
+        Assert.NotEqual(0, safety.SetInterfaceSafetyOptions(Guid.Empty, 3, 3))
+    End Sub
+
 End Class
