@@ -687,7 +687,7 @@ Public Class clsCCVTools
                 If Not strURL.StartsWith("http") Then strURL = URL + strURL
                 Dim DataPath As String = IO.Path.GetFileName(strURL)
                 Dim DataFile As String = Globals.TempFolder + DataPath
-                If DownloadFile(URL + DataPath, DataFile) Then
+                If DownloadFile(strURL, DataFile) Then
                     mDB.ImportTVData(DataFile)
                     System.IO.File.Delete(DataFile)
                 End If
@@ -738,12 +738,12 @@ Public Class clsCCVTools
                 If Integer.Parse(DataEntries(3)) <= LastUpdate Then lNewItem.Checked = False
             ElseIf DataEntries(1) = "Program" And VersionString <> "" Then
                 'Check for new program update
-                If VersionString < DataEntries(2).Replace("Version ", "") Then
+                If New Version(VersionString) < New Version(DataEntries(2).Replace("Version ", "")) Then
                     If MsgBox(GetString("There is a new program version available ({0}).", DataEntries(2).Replace("Version ", "")) + vbNewLine + GetString("Download now?"), MsgBoxStyle.YesNo, GetString("Progam Update available")) = MsgBoxResult.Yes Then
                         Dim strPath As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) & "\CCViewer3\"
                         Dim strURL As String = URL
                         If DataEntries(0).StartsWith("http") Then strURL = ""
-                        If DownloadFile(strURL + DataEntries(0), strPath + DataEntries(0)) Then
+                        If DownloadFile(strURL + DataEntries(0), strPath + IO.Path.GetFileName(DataEntries(0))) Then
                             MsgBox(GetString("{0} has been downloaded to {1}", DataEntries(0), strPath))
                         End If
 

@@ -314,6 +314,7 @@ Public Class ctlAssignEpisodes
         Dim objLITVShow As ListViewItem
 
         listTVShows.BeginUpdate()
+        listTVShows.Items.Clear()
 
         ' With no database the list is left empty but the sorter is still set.
         If mDB IsNot Nothing Then

@@ -9,7 +9,9 @@ Public Class ctlEditInfos
     Public Property AdditionalInfos() As clsCCVInfos
         Get
             ' Rebuilt from the row tags on every read. The instance is the one last passed to the
-            ' setter, so that caller's collection is emptied and refilled in list order.
+            ' setter, so that caller's collection is emptied and refilled in list order; after
+            ' Nothing was passed, a new one.
+            If mAdditionalInfos Is Nothing Then mAdditionalInfos = New clsCCVInfos
             mAdditionalInfos.Clear()
             Dim lItem As ListViewItem
 
@@ -72,6 +74,9 @@ Public Class ctlEditInfos
         End If
 
         lInfo = lItem.Tag
+        ' An edit left without Enter or Escape ends here, so filling the combo box below writes
+        ' nothing back into any row.
+        mCurrentCellType = ""
 
         ' The combo box floats over the clicked cell and is reused for both editable columns.
         cbox.SetBounds(lSubItem.Bounds.X + 5, lSubItem.Bounds.Y + 5, lSubItem.Bounds.Width, lSubItem.Bounds.Height)

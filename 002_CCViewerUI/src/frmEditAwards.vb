@@ -372,8 +372,7 @@ Public Class frmEditAwards
             NewYear = mCCVTools.InputText(Me.mDB.GetString("Enter new year:"), mDB.GetString("Enter Year"), "", Me)
             ' Years must be numeric and at most 3000, the same limit as numMovieYear.Maximum.
             If NewYear = "" OrElse Not IsNumeric(NewYear) OrElse CDbl(NewYear) > 3000 Then Exit Sub
-            If Me.comboYear.Items.Contains(NewYear) Then Me.comboYear.Text = NewYear
-            Me.comboYear.Items.Add(NewYear)
+            If Not Me.comboYear.Items.Contains(NewYear) Then Me.comboYear.Items.Add(NewYear)
             Me.comboYear.Text = NewYear
         End If
         ' A selected year allows adding categories. Entry-level actions stay off until a node is
@@ -786,8 +785,8 @@ Public Class frmEditAwards
             ' Won/Lost have only Nominee or nothing under -> can insert nominee
             e.Effect = DragDropEffects.Move
         ElseIf oNode.Tag = "Song" Then
-            'Song can be added to MovieTitle
-            If targetNode.Tag.ToString.StartsWith("Movie") Then e.Effect = DragDropEffects.Move
+            'Song can be added to MovieTitle that holds nothing yet, as AddSong
+            If targetNode.Tag.ToString.StartsWith("Movie") AndAlso targetNode.Nodes.Count = 0 Then e.Effect = DragDropEffects.Move Else e.Effect = DragDropEffects.None
         Else
             e.Effect = DragDropEffects.None
         End If
@@ -816,7 +815,7 @@ Public Class frmEditAwards
         sfd.Title = mDB.GetString("Export Awards")
         ' Spaces in the suggested file name become underscores.
         sfd.FileName = Filename.Replace(" ", "_")
-        sfd.Filter = mDB.GetString("Compressed Awards XML File") & "|*.7z|" & mDB.GetString("Awards XML File") & "|*.xml|" & mDB.GetString("Awards Text File") & "|*.txt|" & mDB.GetString("Zipped Awards XML File") & "|.zip"
+        sfd.Filter = mDB.GetString("Compressed Awards XML File") & "|*.7z|" & mDB.GetString("Awards XML File") & "|*.xml|" & mDB.GetString("Awards Text File") & "|*.txt|" & mDB.GetString("Zipped Awards XML File") & "|*.zip"
         If sfd.ShowDialog = DialogResult.OK Then
             mDB.ExportAwards(sfd.FileName, Filename)
         End If
@@ -850,8 +849,8 @@ Public Class frmEditAwards
 
     Private Sub numMovieYear_ValueChanged(sender As Object, e As EventArgs) Handles numMovieYear.ValueChanged
         ' change need to be saved
-        If mnumMovieYearChangedByUser AndAlso treeAwards.SelectedNode IsNot Nothing Then
-            ' The chosen year is written back into the movie's tag. The tag is where Save reads it
+        If mnumMovieYearChangedByUser AndAlso treeAwards.SelectedNode IsNot Nothing AndAlso treeAwards.SelectedNode.Tag.ToString.StartsWith("Movie") Then
+            ' The chosen year is written back into the selected movie's tag, never another node's. The tag is where Save reads it
             ' from, so the tag must keep the "Movie|<year>" form.
             treeAwards.SelectedNode.Tag = "Movie|" & numMovieYear.Value
             mSaved = False

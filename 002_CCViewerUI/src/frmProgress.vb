@@ -89,8 +89,9 @@ Public Class frmProgress
     ''' <remarks>Improved Progressbar for percentage (so no updating of labels)</remarks>
     Public Sub ProgressPercentage(ByVal Percentage As Integer)
         ' A repeated positive percentage is skipped, avoiding a redundant repaint and message
-        ' pump. A percentage of 0 always passes, so a reset to zero is redrawn.
-        If Not (progressBar.Value = Percentage And Percentage > 0) Then
+        ' pump, unless the bar still has a count maximum. A percentage of 0 always passes, so a
+        ' reset to zero is redrawn.
+        If Not (progressBar.Value = Percentage And Percentage > 0 And progressBar.Maximum = 100) Then
             ' Maximum is set to 100 before Value, so a percentage above an earlier count maximum
             ' is accepted. For example, after ProgressSetMaxValue(5), a Value of 50 would
             ' otherwise be out of range. Percentage must lie within 0 to 100, or the Value setter

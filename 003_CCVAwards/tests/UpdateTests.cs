@@ -48,6 +48,36 @@ namespace CCVPlugin.Tests
         }
 
         [Fact]
+        public void FilesListedByTheirFullAddressAreFetchedFromThereAndSavedByTheirName()
+        {
+            string root = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "dvdprofiler");
+            foreach (string folder in new[] { "CastCrew", "Data", "Series", "Setup" })
+                Directory.CreateDirectory(Path.Combine(root, folder));
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "dvdprofiler", "CastCrew", "Harbour_Days.xml"), Path.Combine(root, "Series", "Harbour_Days.xml"));
+            File.WriteAllText(Path.Combine(root, "CastCrew", "_List.txt"), "LastUpdate:20261201\nhttp://www.ccv-data.example/dvdprofiler/Series/Harbour_Days.xml|Harbour Days|20261201\n");
+            File.WriteAllText(Path.Combine(root, "Setup", "Setup.exe"), "setup");
+            File.WriteAllText(Path.Combine(root, "Data", "_List.txt"), "LastUpdate:20261201\nhttp://www.ccv-data.example/dvdprofiler/Setup/Setup.exe|Program|Version 3.10|20261201\n");
+            string programFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "CCViewer3");
+            Directory.CreateDirectory(programFolder);
+            File.Delete(Path.Combine(programFolder, "Setup.exe"));
+            string database = Session.NewDatabase();
+            using (var server = new UpdateServer.UpdateServer(Path.GetDirectoryName(root), 0))
+            {
+                WebRequest.DefaultWebProxy = new WebProxy("http://127.0.0.1:" + server.Port);
+                using (var session = new Session(database))
+                    session.Click("Tools\\CCVPlugin\\TV Series", "Online Update...", Listed("Harbour Days"));
+
+                var db = new clsCCVDB();
+                db.Open(database);
+                Assert.Equal("Harbour Days", db.GetTVShows().get_ItemByID("Key_HD1").OriginalTitle);
+                var tools = new CCViewerUI.clsCCVTools { CCVDB = db };
+                Session.Answer(() => tools.DownloadCCVData("Award", "3.9"), Session.Press("Yes"), Session.Press("OK"), Session.Press("Cancel"));
+            }
+            Assert.Equal("setup", File.ReadAllText(Path.Combine(programFolder, "Setup.exe")));
+            File.Delete(Path.Combine(programFolder, "Setup.exe"));
+        }
+
+        [Fact]
         public void WithoutTheServerTheUserIsToldOfTheDownloadError()
         {
             int port;
