@@ -1899,7 +1899,7 @@ Module modImport
       Dim linenr As Integer = 0
       Dim l As String
       Dim AwardName As String = ""
-      Using sr As New StreamReader(FilePath, Encoding.Default)
+      Dim sr As New StreamReader(FilePath, Encoding.Default)
       Dim AwardGrp As New clsCCVAwards
       While Not sr.EndOfStream
         linenr += 1
@@ -1944,7 +1944,7 @@ Module modImport
         End If
       End While
       If AwardGrp.Count > 0 Then mDB.SaveToDB(AwardGrp, AwardName)
-      End Using
+      sr.Close()
     End If
   End Sub
 
