@@ -160,8 +160,8 @@ Partial Public Class clsCCVDB
         ' check. Episodes are removed before the series row and before the in-memory entry.
         TV = mDB.GetTVShows.ItemByID(SeriesID)
         E = TV.Episodes
-        For Each ELine As clsCCVEpisode In E
-            mDB.RemoveEpisode(ELine.EpisodeID)
+        For Each Episode As clsCCVEpisode In E
+            mDB.RemoveEpisode(Episode.EpisodeID)
         Next
         mDB.ExecuteSQL("DELETE FROM TVSeries WHERE SeriesID = '" & ReplaceApos(SeriesID) & "'")
         mDB.GetTVShows.Remove(TV)

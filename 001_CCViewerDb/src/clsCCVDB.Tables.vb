@@ -286,7 +286,7 @@ Partial Public Class clsCCVDB
 
     Public Sub CompactDatabase(ByVal FilePath As String)
         Dim DataFile, DataFileCompact As String
-        Dim dbl As JRO.JetEngine
+        Dim Engine As JRO.JetEngine
 
         Dim FI As New FileInfo(FilePath)
         DataFile = FI.Name
@@ -296,12 +296,12 @@ Partial Public Class clsCCVDB
         ' Replace acts on every place the file name occurs in FilePath, not only at its end.
         DataFileCompact = FilePath.Replace(DataFile, DataFile & "_compacted" & FI.Extension)
 
-        dbl = New JRO.JetEngine
+        Engine = New JRO.JetEngine
         Try
             ' Jet compacts into a separate file and never in place, nor over an existing one, such
             ' as a copy left by an earlier failure. Engine Type=5 writes the copy in Jet 4.0 format.
             System.IO.File.Delete(DataFileCompact)
-            dbl.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DataFileCompact & ";Jet OLEDB:Engine Type=5")
+            Engine.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FilePath, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DataFileCompact & ";Jet OLEDB:Engine Type=5")
             ' The compacted file overwrites the original only after compaction succeeded. If the
             ' copy fails, the original is kept and the _compacted file is left on disk.
             System.IO.File.Copy(DataFileCompact, FilePath, True)

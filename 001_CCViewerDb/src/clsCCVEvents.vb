@@ -102,8 +102,8 @@ Public Class clsCCVEvents
 
     Public Sub WriteXML(ByVal XMLWriter As System.Xml.XmlWriter, ByVal ExportType As clsCCVDB.CCVExportType)
         XMLWriter.WriteStartElement("Events")
-        For Each Event1 As clsCCVEvent In List
-            Event1.WriteXML(XMLWriter, ExportType)
+        For Each CurEvent As clsCCVEvent In List
+            CurEvent.WriteXML(XMLWriter, ExportType)
         Next
         XMLWriter.WriteEndElement()
     End Sub

@@ -13,11 +13,11 @@ Public Class clsCCVFeatures
         ' Truncation comes before the duplicate check, so two names sharing their first 255
         ' characters count as one.
         value = Left(value, 255)
-        Dim AddFeature1 As String
-        For Each AddFeature1 In List
+        Dim CurFeature As String
+        For Each CurFeature In List
             ' Add ignores case here, but Contains, IndexOf, Remove and the export tests compare
             ' with exact case.
-            If AddFeature1.ToLower = value.ToLower Then
+            If CurFeature.ToLower = value.ToLower Then
                 Exit Sub
             End If
         Next

@@ -54,9 +54,9 @@ Public Class clsCCVInfos
         Return Me(List.Add(New clsCCVInfo))
     End Function
     Public Function Contains(ByVal value As String) As Boolean
-        Dim Info1 As clsCCVInfo
-        For Each Info1 In List
-            If Info1.Name = value Then
+        Dim Info As clsCCVInfo
+        For Each Info In List
+            If Info.Name = value Then
                 Return True
             End If
         Next
@@ -64,10 +64,10 @@ Public Class clsCCVInfos
     End Function
 
     Public Function InfoByName(ByVal value As String) As clsCCVInfo
-        Dim Info1 As clsCCVInfo
-        For Each Info1 In List
-            If Info1.Name = value Then
-                Return Info1
+        Dim Info As clsCCVInfo
+        For Each Info In List
+            If Info.Name = value Then
+                Return Info
             End If
         Next
         ' When nothing matches, this returns a new entry that is not in the list, so changes to it
@@ -89,11 +89,11 @@ Public Class clsCCVInfos
     ''' </summary>
     Public Sub AddOrUpdateInfo(ByVal name As String, ByVal value As String)
         If Contains(name) Then
-            Dim CurInfo1 As clsCCVInfo = InfoByName(name)
+            Dim CurInfo As clsCCVInfo = InfoByName(name)
             If value = "" Then
-                Remove(CurInfo1)
+                Remove(CurInfo)
             Else
-                CurInfo1.Value = value
+                CurInfo.Value = value
             End If
         ElseIf value <> "" Then
             AddInfo(New clsCCVInfo(name, value))
@@ -102,13 +102,13 @@ Public Class clsCCVInfos
 
     Public Sub AddOrUpdateInfo(ByVal name As String, ByVal value As String, ByVal type As String)
         If Contains(name) Then
-            Dim CurInfo1 As clsCCVInfo = InfoByName(name)
+            Dim CurInfo As clsCCVInfo = InfoByName(name)
             If value = "" Then
-                Remove(CurInfo1)
+                Remove(CurInfo)
             Else
-                CurInfo1.Value = value
+                CurInfo.Value = value
                 ' This overload also replaces Type, even with "".
-                CurInfo1.Type = type
+                CurInfo.Type = type
             End If
         ElseIf value <> "" Then
             AddInfo(New clsCCVInfo(name, value, type))

@@ -5,7 +5,7 @@ Public Class clsCCVRetailer
   Private mName As String = ""
   Private mType As String = ""
   Private mWebsite As String = ""
-  Private mIsAvtive As Boolean = True
+  Private mIsActive As Boolean = True
 
   Public Property Name() As String
     Get
@@ -36,10 +36,10 @@ Public Class clsCCVRetailer
 
   Public Property IsActive() As Boolean
     Get
-      Return mIsAvtive
+      Return mIsActive
     End Get
     Set(ByVal value As Boolean)
-      mIsAvtive = value
+      mIsActive = value
     End Set
   End Property
 

@@ -86,7 +86,7 @@ Public Class clsCCVTVShows
         Return Me(List.Add(Show))
     End Function
 
-    Public Function Contains(ByVal value As clsCCVTVShow) As [Boolean]
+    Public Function Contains(ByVal value As clsCCVTVShow) As Boolean
         Return List.Contains(value)
     End Function
 
