@@ -244,7 +244,7 @@ Public Class clsCCVCredit
         Dim lngEnd As Integer
         Dim strCommon As String
         Dim strNext As String
-        Dim bNextIsLastname As Boolean
+        Dim bNextIsMiddleName As Boolean
 
         ' Already split for the current name.
         If mListNames.Count <> 0 Then
@@ -298,7 +298,6 @@ Public Class clsCCVCredit
                         strFirst = strFirst & " " & strarrNames(1)
                         lngStart = 1
                 End Select
-lblMiddle:
 
                 ' lngStart now points at the first word that may become a middle name.
                 lngStart = lngStart + 1
@@ -323,10 +322,10 @@ lblMiddle:
                 lngEnd = lngEnd - 1
 
                 If lngStart <= lngEnd Then
-                    bNextIsLastname = False
+                    bNextIsMiddleName = False
 
                     ' Words are walked right to left, so particles next to the last name join it.
-                    ' Once a word goes to the middle name, bNextIsLastname sends every word to its
+                    ' Once a word goes to the middle name, bNextIsMiddleName sends every word to its
                     ' left there too.
                     For lngIndex = lngEnd To lngStart Step -1
                         ' Goes to the middle name: a word without a trailing comma that is not a
@@ -346,14 +345,12 @@ lblMiddle:
                         And Not LCase(strarrNames(lngIndex)) = "lee")) _
                         Or (InStr(1, strarrNames(lngIndex), ".") And _
                         Not (LCase(strarrNames(lngIndex)) = "st." Or strarrNames(lngIndex) = "v.")) _
-                        Or bNextIsLastname Then
-lblLastname:
+                        Or bNextIsMiddleName Then
                             strMid = strarrNames(lngIndex) & " " & strMid
 
-                            bNextIsLastname = True
+                            bNextIsMiddleName = True
                         Else
 
-lblFirst:
                             strLast = strarrNames(lngIndex) & " " & strLast
 
                         End If
