@@ -2041,7 +2041,6 @@ Module modImport
   Private Function IMDbExtractTitle(ByVal istring As String, ByVal Mode As String) As String
     Dim strTitle As String = ""
     Dim strYear As String = ""
-    On Error GoTo L0
     istring = Replace(istring, " (TV)", "")
     istring = Replace(istring, " (V)", "")
     istring = Replace(istring, " (VG)", "")
@@ -2067,12 +2066,9 @@ Module modImport
     End If
     strTitle = Replace(strTitle, """", "")
     Return strTitle & "|" & strYear
-L0:
-    Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
   End Function
 
   Private Function ExtractName(ByVal istring As String) As String
-    On Error GoTo L0
     If InStr(1, istring, "(aka ") <> 0 Then
       istring = Replace(istring, "(aka ", "")
       istring = Left(istring, Len(istring) - 1)
@@ -2095,8 +2091,6 @@ L0:
     istring = Replace(istring, " (X)", "")
     istring = Replace(istring, " in Englishcredits", "")
     Return istring
-L0:
-    Err.Raise(Err.Number, Err.Source, Err.Description, Err.HelpFile, Err.HelpContext)
   End Function
 
   Friend Sub ImportIMDbData_intern(ByVal FilePath As String)
@@ -2152,7 +2146,7 @@ L0:
       linenr += 1
       'AKANames have a different ending
       While Not sr.EndOfStream
-        If Condition(l, strMode) Then
+        If IsEntryStart(l, strMode) Then
           If Not strMode = "IMDbAKANames" Then
             Dim result() As String = Split(IMDbExtractTitle(l, strMode), "|")
             strIMDbData = ""
@@ -2177,7 +2171,7 @@ L0:
             linenr += 1
             'Info-Begin has been found
             If profilesList.Count > 0 Then
-              While Not sr.EndOfStream And Not (Condition(l, strMode) Or (Left(l, 4) = "----"))
+              While Not sr.EndOfStream And Not (IsEntryStart(l, strMode) Or (Left(l, 4) = "----"))
                 l = Replace(l, "PL: ", "")
                 l = Replace(l, "RE: ", "")
 
@@ -2220,7 +2214,7 @@ L0:
             l = sr.ReadLine
             linestart += Len(l)
             linenr += 1
-            While Not sr.EndOfStream And Not Condition(l, strMode) And Not l = ""
+            While Not sr.EndOfStream And Not IsEntryStart(l, strMode) And Not l = ""
               tmpFSName = ExtractName(Trim(l))
               l = sr.ReadLine
               linestart += Len(l)
@@ -2249,7 +2243,7 @@ L0:
     End Try
   End Sub
 
-  Private Function Condition(ByVal line As String, ByVal Mode As String) As Boolean
+  Private Function IsEntryStart(ByVal line As String, ByVal Mode As String) As Boolean
     Dim tmpBool As Boolean = False
     If Mode = "IMDbTitles" Or Mode = "IMDbMovieLinks" Or Mode = "IMDbAKANames" Then
       If Not line = "" And Not Left(line, 1) = " " Then
