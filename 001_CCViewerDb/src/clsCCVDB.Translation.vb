@@ -78,7 +78,7 @@ Partial Public Class clsCCVDB
     ''' an unknown str is added as its own translation, so the table collects every text it is asked
     ''' for.
     ''' </summary>
-    Public Function GetString(ByVal str As String, ByVal ParamArray args0() As Object) As String
+    Public Function GetString(ByVal str As String, ByVal ParamArray Args() As Object) As String
         Dim bFound As Boolean
 
         If str = "" Then Return ""
@@ -105,8 +105,8 @@ Partial Public Class clsCCVDB
         ' Formatting runs after translation, so the key is the template with its placeholders. The
         ' one-argument overload passes Nothing and never formats, so braces in plain texts stay
         ' literal. String.Format throws FormatException if a translation has malformed braces or
-        ' an index beyond args0.
-        If Not args0 Is Nothing Then Return String.Format(str, args0)
+        ' an index beyond Args.
+        If Not Args Is Nothing Then Return String.Format(str, Args)
         Return str
 
     End Function
@@ -144,7 +144,7 @@ Partial Public Class clsCCVDB
     ''' </summary>
     Public Function GetAdditionalInfosByProfileID(ByVal ProfileID As String) As clsCCVInfos
 
-        Dim mInfos As New clsCCVInfos
+        Dim Infos As New clsCCVInfos
         Dim DT As DataTable
         Dim Info As clsCCVInfo
         If Not IsNothing(mDB) Then
@@ -155,11 +155,11 @@ Partial Public Class clsCCVDB
                 Info.Value = DR.Item("InfoValue").ToString
                 Info.Type = DR.Item("InfoType").ToString
                 Info.Category = DR.Item("InfoCategory").ToString
-                mInfos.AddInfo(Info)
+                Infos.AddInfo(Info)
             Next
         End If
 
-        Return mInfos
+        Return Infos
 
     End Function
 #End Region
@@ -289,16 +289,16 @@ Partial Public Class clsCCVDB
         Dim CastCrewField As String
         Dim Ep As clsCCVEpisode
         Dim IsSelected As Boolean
-        Dim mProfiles As clsCCVProfiles
+        Dim MovieProfiles As clsCCVProfiles
         Dim Profile As clsCCVProfile
         Dim SortBy As String
 
-        Dim mAppearances As New ArrayList
+        Dim Appearances As New ArrayList
 
         If CreditName = "" Then
-            Return mAppearances
+            Return Appearances
         End If
-        If Not bIncludeTVData And Not bIncludeMovieData Then Return mAppearances
+        If Not bIncludeTVData And Not bIncludeMovieData Then Return Appearances
 
         CastCrewField = "c.Name"
         ' -1 is a sentinel: search the DubbingArtist column instead of Name, and filter by no
@@ -343,12 +343,12 @@ Partial Public Class clsCCVDB
                     ' Skipping episodes already collected means a person who is both cast and
                     ' crew, or credited under two aliases, yields one entry. A row that was not
                     ' selected does not block a later row for the same episode.
-                    If mAppearances.Contains(Ep) Then Continue For
+                    If Appearances.Contains(Ep) Then Continue For
 
                     IsSelected = False
                     If DR.Item("IsCast") And IncludeCast Then IsSelected = True
                     If Not DR.Item("IsCast") And IncludeCrew Then IsSelected = True
-                    If IsSelected Then mAppearances.Add(Ep)
+                    If IsSelected Then Appearances.Add(Ep)
                 End If
             Next
             If AliasCount <> 0 Then
@@ -372,11 +372,11 @@ Partial Public Class clsCCVDB
                         For Each DR As DataRow In DT.Rows
                             If BirthYear = "0" Or DR.Item("BirthYear").ToString = BirthYear Then
                                 Ep = GetTVShows.GetEpisodeByID(DR.Item("EpisodeID").ToString)
-                                If mAppearances.Contains(Ep) Then Continue For
+                                If Appearances.Contains(Ep) Then Continue For
                                 IsSelected = False
                                 If DR.Item("IsCast") And IncludeCast Then IsSelected = True
                                 If Not DR.Item("IsCast") And IncludeCrew Then IsSelected = True
-                                If IsSelected Then mAppearances.Add(Ep)
+                                If IsSelected Then Appearances.Add(Ep)
                             End If
                         Next
                     End If
@@ -384,7 +384,7 @@ Partial Public Class clsCCVDB
             End If
         End If
         If bIncludeMovieData Then
-            mProfiles = New clsCCVProfiles
+            MovieProfiles = New clsCCVProfiles
             ' There is no ORDER BY here because the movies are sorted by title after they are
             ' collected.
             Query = "SELECT m.Title, m.SortTitle, m.OriginalSortTitle, m.CustomTitle, m.CustomSortTitle, c.ProfileID, c.Role, c.Name, c.DubbingArtist, m.OriginalTitle, c.IsCast, c.BirthYear, c.IsVoice, c.IsUncredited, c.IsCreditOnly FROM CastCrew c, Profiles m WHERE " _
@@ -394,11 +394,11 @@ Partial Public Class clsCCVDB
             For Each DR As DataRow In DT.Rows
                 If BirthYear = "0" Or DR.Item("BirthYear").ToString = BirthYear Then
                     Profile = GetProfiles.ItemByID(DR.Item("ProfileID").ToString)
-                    If mAppearances.Contains(Profile) Then Continue For
+                    If Appearances.Contains(Profile) Then Continue For
                     IsSelected = False
                     If DR.Item("IsCast") And IncludeCast Then IsSelected = True
                     If Not DR.Item("IsCast") And IncludeCrew Then IsSelected = True
-                    If IsSelected Then mProfiles.AddProfile(Profile)
+                    If IsSelected Then MovieProfiles.AddProfile(Profile)
                 End If
             Next
             If AliasCount <> 0 Then
@@ -412,28 +412,28 @@ Partial Public Class clsCCVDB
                         For Each DR As DataRow In DT.Rows
                             If BirthYear = "0" Or DR.Item("BirthYear").ToString = BirthYear Then
                                 Profile = GetProfiles.ItemByID(DR.Item("ProfileID").ToString)
-                                If mAppearances.Contains(Profile) Then Continue For
+                                If Appearances.Contains(Profile) Then Continue For
                                 IsSelected = False
                                 If DR.Item("IsCast") And IncludeCast Then IsSelected = True
                                 If Not DR.Item("IsCast") And IncludeCrew Then IsSelected = True
-                                If IsSelected Then mProfiles.AddProfile(Profile)
+                                If IsSelected Then MovieProfiles.AddProfile(Profile)
                             End If
                         Next
                     End If
                 Next
             End If
 
-            mProfiles.SortByTitle(bUseOriginalTitleForSorting, bUseCustomTitleForSorting)
+            MovieProfiles.SortByTitle(bUseOriginalTitleForSorting, bUseCustomTitleForSorting)
 
             'Distinct entries
-            For Each Profile In mProfiles
-                ' The Contains checks above look at mAppearances, which holds no profiles until
+            For Each Profile In MovieProfiles
+                ' The Contains checks above look at Appearances, which holds no profiles until
                 ' this loop, so this test is what keeps each profile once.
-                If Not mAppearances.Contains(Profile) Then mAppearances.Add(Profile)
+                If Not Appearances.Contains(Profile) Then Appearances.Add(Profile)
             Next
         End If
 
-        Return mAppearances
+        Return Appearances
 
     End Function
 
