@@ -2,7 +2,6 @@ Imports System.Data
 Imports System.Data.SQLite
 
 Partial Public Class clsCCVDB
-    Implements IObjectSafety
 
 
     Public Function AddRetailer(ByVal Name As String, ByVal Type As String, ByVal Website As String) As Boolean

@@ -11,7 +11,6 @@ Imports Microsoft.Win32
 Imports System.Math
 
 Partial Public Class clsCCVDB
-    Implements IObjectSafety
 
 #Region "Database connection"
     Public Enum CCVExportType

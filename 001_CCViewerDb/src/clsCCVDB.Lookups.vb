@@ -2,7 +2,6 @@ Imports System.Xml
 Imports System.Text
 
 Partial Public Class clsCCVDB
-    Implements IObjectSafety
 
 #Region "Member variables"
 

@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 
 
 Partial Public Class clsCCVDB
-  Implements IObjectSafety
 
   ''' <summary>
   ''' The profile's episode links are replaced as a whole. An empty episode collection leaves the

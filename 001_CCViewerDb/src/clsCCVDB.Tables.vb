@@ -8,7 +8,6 @@ Imports System.Runtime.InteropServices
 Imports System.IO
 
 Partial Public Class clsCCVDB
-    Implements IObjectSafety
 
     Private bUseTranslation As Boolean = False
 

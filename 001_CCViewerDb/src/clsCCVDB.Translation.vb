@@ -10,7 +10,6 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 Partial Public Class clsCCVDB
-    Implements IObjectSafety
 
 #Region "Declarations"
 
