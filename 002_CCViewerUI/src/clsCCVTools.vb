@@ -249,8 +249,8 @@ Public Class clsCCVTools
         If mDB Is Nothing Then Return str Else Return mDB.GetString(str)
     End Function
 
-    Public Function GetString(ByVal str As String, ParamArray args0() As Object) As String
-        If mDB Is Nothing Then Return String.Format(str, args0) Else Return mDB.GetString(str, args0)
+    Public Function GetString(ByVal str As String, ParamArray Args() As Object) As String
+        If mDB Is Nothing Then Return String.Format(str, Args) Else Return mDB.GetString(str, Args)
     End Function
 
     Public Sub ShowCastList(ByRef lView As ListView, ByRef CCVCast As CCViewerDb.clsCCVCredits, ByVal LastNameFirst As Boolean)
@@ -265,7 +265,7 @@ Public Class clsCCVTools
         Dim Padding As Integer = 0
 
         'Write actors to listview
-        Dim strDev As String = ""
+        Dim strDiv As String = ""
         Dim lItem As ListViewItem = Nothing
         For Each Credit As CCViewerDb.clsCCVCredit In CCVCast
             Dim CreditRole As String
@@ -290,11 +290,11 @@ Public Class clsCCVTools
                     End If
                     lItem.Font = New System.Drawing.Font(lItem.Font, FontStyle.Bold)
                     If CreditRole = "[DivEpisode]" And lItem.Index > 0 Then lView.Items.Insert(lItem.Index, "")
-                    strDev = lItem.Text
+                    strDiv = lItem.Text
                 Else
                     'End of Divider
                     Padding = 0
-                    strDev = ""
+                    strDiv = ""
                 End If
             Else
                 If LastNameFirst Then
@@ -309,7 +309,7 @@ Public Class clsCCVTools
                 End If
 
                 'Character
-                If strDev = CreditRole Then CreditRole = ""
+                If strDiv = CreditRole Then CreditRole = ""
                 If Credit.IsVoice Then CreditRole += " " + GetString("(voice)")
                 If Credit.IsUncredited Then CreditRole += " " + GetString("(uncredited)")
                 If Credit.IsCreditOnly Then CreditRole += " " + GetString("(credit only)")
@@ -370,14 +370,14 @@ Public Class clsCCVTools
         'Write actors to listview
         Dim lItem As ListViewItem
         Dim strDiv As String = ""
-        Dim strDev As String = ""
+        Dim strGroup As String = ""
         Dim strName, IDString As String
         For Each Credit As CCViewerDb.clsCCVCredit In CCVCrew
             Dim CreditRole As String
             If String.IsNullOrEmpty(Credit.Role) Then CreditRole = "" Else CreditRole = Credit.Role
             If CreditRole = "[DivEpisode]" Then
                 'Episode:
-                strDev = ""
+                strGroup = ""
                 lItem = lView.Items.Add(Credit.FullName)
                 lItem.Tag = Credit
                 lItem.Group = lView.Groups(strDiv + "Default")
@@ -392,18 +392,18 @@ Public Class clsCCVTools
                 lItem = lView.Items.Add(Credit.FullName)
                 lItem.Tag = Credit
                 lItem.ForeColor = Color.BlueViolet
-                strDev = strDiv + "Default"
-                lItem.Group = lView.Groups(strDev)
+                strGroup = strDiv + "Default"
+                lItem.Group = lView.Groups(strGroup)
                 Dim Index As Integer = CCVCrew.IndexOf(Credit) + 1
                 If Not CCVCrew.Count <= Index Then
                     Dim NextCreditRole As String = CCVCrew(Index).Role
                     If mDB.CrewMapping.ContainsKey(NextCreditRole) Then
-                        strDev = strDiv + mDB.CrewMapping(NextCreditRole)
-                        lItem.Group = lView.Groups(strDev)
+                        strGroup = strDiv + mDB.CrewMapping(NextCreditRole)
+                        lItem.Group = lView.Groups(strGroup)
                     End If
                 End If
             ElseIf CreditRole = "[DivEnd]" Then
-                strDev = ""
+                strGroup = ""
             Else
                 'normal line
                 If LastNameFirst Then
@@ -427,10 +427,10 @@ Public Class clsCCVTools
                 Else
                     lItem.Group = lView.Groups(IDString)
                 End If
-                If IDString <> strDev Then strDev = ""
+                If IDString <> strGroup Then strGroup = ""
 
                 'Indent, if in GroupId
-                If strDev <> "" Then lItem.IndentCount = 1
+                If strGroup <> "" Then lItem.IndentCount = 1
 
                 lItem.Tag = Credit
 
