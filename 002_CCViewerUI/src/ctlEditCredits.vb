@@ -284,7 +284,6 @@ Public Class ctlEditCredits
     End Sub
     Public Sub New()
         InitializeComponent()
-        Dim db As clsCCVDB = mDB
     End Sub
     Public Sub SetCCVDB(ByRef CCVDB As clsCCVDB)
         mDB = CCVDB

@@ -87,10 +87,10 @@ Public Class ctlEditInfos
         If lItem.SubItems.IndexOf(lSubItem) = 1 Then    'Value is Type
             cbox.Items.Add(mDB.GetString("Link"))
 
-            Dim Dr As DataTable
-            Dr = mDB.OpenRecordSet("SELECT DISTINCT InfoType FROM AdditionalInfo ORDER BY 1")
+            Dim dt As DataTable
+            dt = mDB.OpenRecordSet("SELECT DISTINCT InfoType FROM AdditionalInfo ORDER BY 1")
 
-            For Each row As DataRow In Dr.Rows
+            For Each row As DataRow In dt.Rows
                 If row("InfoType").ToString() <> "" Then
                     ' The check compares translated text, so stored values that display the same
                     ' appear once, and values matching a fixed entry are not listed twice.
@@ -113,10 +113,10 @@ Public Class ctlEditInfos
             cbox.Items.Add(mDB.GetString("General Information"))
             cbox.Items.Add(mDB.GetString("Games"))
 
-            Dim Dr As DataTable
-            Dr = mDB.OpenRecordSet("SELECT DISTINCT InfoCategory FROM AdditionalInfo ORDER BY 1")
+            Dim dt As DataTable
+            dt = mDB.OpenRecordSet("SELECT DISTINCT InfoCategory FROM AdditionalInfo ORDER BY 1")
 
-            For Each row As DataRow In Dr.Rows
+            For Each row As DataRow In dt.Rows
                 If row("InfoCategory").ToString() <> "" Then
                     If Not cbox.Items.Contains(mDB.GetString(row("InfoCategory").ToString())) Then
                         cbox.Items.Add(mDB.GetString(row("InfoCategory").ToString()))

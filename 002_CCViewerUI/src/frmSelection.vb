@@ -66,7 +66,7 @@ Public Class frmSelection
         x.SubItems.Add(ItemSort)
         ' Items start checked, so the default selection is everything.
         x.Checked = True
-        x.Tag = CType(ItemID, String)
+        x.Tag = ItemID
 
         Return x
     End Function
