@@ -37,10 +37,10 @@ Public Class frmProgress
     End Property
 
     ''' <summary>
-    ''' Event handler for setting the number/maximum of a progress of clsCCVProgress. Calls: ProgressSetMaxValue(Integer)
+    ''' Event handler for setting the number/maximum of a progress of clsCCVDB. Calls: ProgressSetMaxValue(Integer)
     ''' the invoked method sets the value of the Progress Bar and set value and sets the MaxValue
     ''' </summary>
-    ''' <param name="sender">Object: (CCViewerDb.clsCCVProgress) The class in which the method is performed</param>
+    ''' <param name="sender">Object: (CCViewerDb.clsCCVDB) The class in which the method is performed</param>
     ''' <param name="e">ProgressEventargs: Numbers and maximum (MaxValue)</param>
     ''' <remarks></remarks>
     Public Sub ProgressSetMaxValue(ByVal sender As Object, ByVal e As ProgressEventArgs)
@@ -74,7 +74,7 @@ Public Class frmProgress
     ''' Event handler for percentage count of a progress. Calls: ProgressPercentage(Integer)
     ''' The Percentage is forwarded to the ProgressBar of this form.
     ''' </summary>
-    ''' <param name="sender">Object: (CCViewerDb.clsCCVProgress) The class in which the method is performed</param>
+    ''' <param name="sender">Object: (CCViewerDb.clsCCVDB) The class in which the method is performed</param>
     ''' <param name="e">ProgressEventargs; indicating the number of percent of loading conducted.</param>
     ''' <remarks></remarks>
     Public Sub ProgressPercentage(ByVal sender As Object, ByVal e As ProgressEventArgs)
@@ -128,7 +128,7 @@ Public Class frmProgress
     ''' Event handler that makes a message str. capable of the Tuple StrID. Calls ProgressIncrease(String)
     ''' increases the value of the progress bar with 1 and puts a description in ISAddInfo
     ''' </summary>
-    ''' <param name="sender">Object: (CCViewerDb.clsCCVProgress) The class in which the method is performed</param>
+    ''' <param name="sender">Object: (CCViewerDb.clsCCVDB) The class in which the method is performed</param>
     ''' <param name="e">ProgressEventargs with an ID to message str. and the corresponding filename</param>
     ''' <remarks></remarks>
     Public Sub ProgressIncrease(ByVal sender As Object, ByVal e As ProgressEventArgs)
@@ -184,7 +184,7 @@ Public Class frmProgress
     ''' Event handler that makes an informative str. and possible arguments of the Tuple StrID. Calls AddInfo(String)
     ''' puts a description of the InfoString in ISAddInfo
     ''' </summary>
-    ''' <param name="sender">Object: (CCViewerDb.clsCCVProgress) The class in which the method is performed</param>
+    ''' <param name="sender">Object: (CCViewerDb.clsCCVDB) The class in which the method is performed</param>
     ''' <param name="e">ProgressEventargs with an ID and arguments to informative str.</param>
     ''' <remarks></remarks>
     Public Sub AddInfo(ByVal sender As Object, ByVal e As ProgressEventArgs)
@@ -201,7 +201,7 @@ Public Class frmProgress
     ''' <summary>
     ''' Event handler that writes a sub string to the information str. Calls AddSubInfo(String)
     ''' </summary>
-    ''' <param name="sender">Object: (CCViewerDb.clsCCVProgress) The class in which the method is performed</param>
+    ''' <param name="sender">Object: (CCViewerDb.clsCCVDB) The class in which the method is performed</param>
     ''' <param name="e">ProgressEventargs with an informative sub str.</param>
     ''' <remarks></remarks>
     Public Sub AddSubInfo(ByVal sender As Object, ByVal e As ProgressEventArgs)
