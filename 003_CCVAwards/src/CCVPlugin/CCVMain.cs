@@ -550,9 +550,6 @@ namespace CCVPlugin
 					break;
 				case 700:
 					{
-						object Items = DVDProfilerAPI.GetInterfaceColor(2);
-						Items = DVDProfilerAPI.GetInterfaceColor(0);
-					
 						if (AwardForm != null)
 						{
 							ColorForm(AwardForm);
@@ -1513,15 +1510,14 @@ namespace CCVPlugin
 				string MiddleName = string.Empty;
 				string LastName = string.Empty;
 				int BirthYear = 0;
-				string comp = string.Empty;
 
 				if (IsCast)
 				{
-					SourceDVD.GetCastByIndex(index, out FirstName, out MiddleName, out LastName, out BirthYear, out string _, out comp, out bool _, out bool _, out bool _);
+					SourceDVD.GetCastByIndex(index, out FirstName, out MiddleName, out LastName, out BirthYear, out string _, out string _, out bool _, out bool _, out bool _);
 				}
 				else
 				{
-					SourceDVD.GetCrewByIndex(index, out FirstName, out MiddleName, out LastName, out BirthYear, out int _, out int _, out comp);
+					SourceDVD.GetCrewByIndex(index, out FirstName, out MiddleName, out LastName, out BirthYear, out int _, out int _, out string _);
 				}
 				
 				// The name is built as first, middle and last joined by spaces, then trimmed.
@@ -1550,8 +1546,7 @@ namespace CCVPlugin
 
 		private void HandleDVDSelected()
 		{
-			IDVDInfo SourceDVD = null;
-			SourceDVD = DVDProfilerAPI.GetDisplayedDVD();
+			IDVDInfo SourceDVD = DVDProfilerAPI.GetDisplayedDVD();
 			if (AwardForm != null || InfoForm != null || EpisodesForm != null)
 			{
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelAwards))
@@ -1576,12 +1571,9 @@ namespace CCVPlugin
 				clsCCVProfile Profile = new clsCCVProfile("Key_" + SourceDVD.GetProfileID());
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelEpisodes))
 				{
-					if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelEpisodes))
-					{
-						ListView lstEpisode = (ListView)EpisodesForm.Controls["listEpisodes"];
-						clsCCVEpisodes Episodes = Profile.Episodes;
-						mTools.ShowEpisodes(ref lstEpisode, ref Episodes, DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenUseOriginalTitle), true);
-					}
+					ListView lstEpisode = (ListView)EpisodesForm.Controls["listEpisodes"];
+					clsCCVEpisodes Episodes = Profile.Episodes;
+					mTools.ShowEpisodes(ref lstEpisode, ref Episodes, DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenUseOriginalTitle), true);
 				}
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelCast) || DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelCrew))
 				{
