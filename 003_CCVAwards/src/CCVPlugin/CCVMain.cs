@@ -1558,10 +1558,10 @@ namespace CCVPlugin
 					{
 						MyMovieTitle = SourceDVD.GetTitle();
 					}
-					int MyReleaseDate = SourceDVD.GetProductionYear();
+					int MyProductionYear = SourceDVD.GetProductionYear();
 					if (mCCVDB.IsDBOpen)
 					{
-						AwardForm.DisplayAwards(mCCVDB.GetMovieAwards(MyMovieTitle, MyReleaseDate), clsCCVTools.AwardMode.Movie);
+						AwardForm.DisplayAwards(mCCVDB.GetMovieAwards(MyMovieTitle, MyProductionYear), clsCCVTools.AwardMode.Movie);
 					}
 				}
 				if (DVDProfilerAPI.GetRegisteredMenuItemChecked(MenuTokenPanelInfos))
@@ -1984,8 +1984,8 @@ namespace CCVPlugin
 			{
 				MyMovieTitle = SourceDVD.GetTitle();
 			}
-			int MyReleaseDate = SourceDVD.GetProductionYear();
-			clsCCVAwards Awards = mCCVDB.GetMovieAwards(MyMovieTitle, MyReleaseDate);
+			int MyProductionYear = SourceDVD.GetProductionYear();
+			clsCCVAwards Awards = mCCVDB.GetMovieAwards(MyMovieTitle, MyProductionYear);
 
 			// The array is sized to the award count, and entries fill indices 0 to Count-1 in
 			// enumeration order. With no awards this yields an empty array and no entry lines.
