@@ -49,7 +49,7 @@ namespace CCVAwards
             if (e.Node.Tag == null) return;
 
             string nodeInfo = e.Node.Tag.ToString();
-            string category = e.Node.Text;
+            string nodeText = e.Node.Text;
 
             if (nodeInfo == null || nodeInfo == "") return;
             
@@ -62,7 +62,7 @@ namespace CCVAwards
             {
                 case "Nominee":
                     {
-                        string nomineeName = category;
+                        string nomineeName = nodeText;
                         if (nomineeName.IndexOf("(") != -1)
                         {
                             // Cuts at the first "(" and trims, so "Name (1950)" becomes "Name".
@@ -72,19 +72,19 @@ namespace CCVAwards
                         break;
                     }
                 case "Movie":
-                    DisplayAwards(mCCVDB.GetMovieAwards(category, int.Parse(nodeContent[1])), clsCCVTools.AwardMode.Movie);
+                    DisplayAwards(mCCVDB.GetMovieAwards(nodeText, int.Parse(nodeContent[1])), clsCCVTools.AwardMode.Movie);
                     break;
                 case "Category":
                    {
                         string Category;
-                        if (category.LastIndexOf("(") != -1)
+                        if (nodeText.LastIndexOf("(") != -1)
                         {
                             // "Best Actor (1995)" gives category "Best Actor".
-                            Category = category.Substring(0, category.LastIndexOf("(") - 1);
+                            Category = nodeText.Substring(0, nodeText.LastIndexOf("(") - 1);
                         }
                         else
                         {
-                            Category = category;
+                            Category = nodeText;
                         }
                         // The tag "Category|award|year|category" names the award and year to show.
                         DisplayAwards(mCCVDB.FindAwardsByYear(nodeContent[1],
