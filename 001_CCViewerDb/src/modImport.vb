@@ -940,13 +940,13 @@ Module modImport
                       End If
                       If IsDBNull(CurrentRow(intCol)) Then
                         Select Case CurrentTable.Columns(intCol).DataType
-                          Case GetType(System.Type).GetType("System.Boolean")
+                          Case System.Type.GetType("System.Boolean")
                             CurrentRow(intCol) = False
-                          Case GetType(System.Type).GetType("System.String")
+                          Case System.Type.GetType("System.String")
                             CurrentRow(intCol) = ""
-                          Case GetType(System.Type).GetType("System.Integer")
+                          Case System.Type.GetType("System.Integer")
                             CurrentRow(intCol) = 0
-                          Case GetType(System.Type).GetType("System.Double")
+                          Case System.Type.GetType("System.Double")
                             CurrentRow(intCol) = 0
                         End Select
                       End If
@@ -1010,18 +1010,18 @@ Module modImport
                   Dim intCol As Integer
                   For intCol = 0 To CurrentTable.Columns.Count - 1
                     Select Case CurrentTable.Columns(intCol).DataType
-                      Case GetType(System.Type).GetType("System.Boolean")
+                      Case System.Type.GetType("System.Boolean")
                         tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "False"
-                      Case GetType(System.Type).GetType("System.String")
+                      Case System.Type.GetType("System.String")
                         Select Case CurrentTable.Columns(intCol).ColumnName
                           Case "ReceivedFrom", "PurchasePlace"
                             tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "null"
                           Case Else
                             tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "''"
                         End Select
-                      Case GetType(System.Type).GetType("System.Integer"), GetType(System.Type).GetType("System.Int32"), GetType(System.Type).GetType("System.Int64")
+                      Case System.Type.GetType("System.Integer"), System.Type.GetType("System.Int32"), System.Type.GetType("System.Int64")
                         tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "0"
-                      Case GetType(System.Type).GetType("System.Double")
+                      Case System.Type.GetType("System.Double")
                         tmpFields.Item(CurrentTable.Columns(intCol).ColumnName) = "0"
                     End Select
 
