@@ -787,8 +787,6 @@ Module modExport
 
             Case ".7z", ".zip"
 
-                Dim proc As New Process
-
                 ' The temp folder may not exist yet, and XmlDocument.Save would fail without it.
                 Directory.CreateDirectory(TempFolder)
                 Dim XMLPath As String = TempFolder & Path.GetFileNameWithoutExtension(FilePath) & ".xml"
