@@ -177,7 +177,6 @@ Public Class clsCCVTVShows
     Public Sub InitAllCredits()
         'First Dims needed for this statement 
         Dim rsCredits As DataTable
-        Dim Credits As clsCCVCredits
         Dim CastCredits As clsCCVCredits = Nothing
         Dim CrewCredits As clsCCVCredits = Nothing
         'Init the recordset
