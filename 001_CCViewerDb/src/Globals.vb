@@ -137,10 +137,10 @@ Module Globals
   Friend Sub FillLocalities()
 
     Localities.Clear()
-    For Each node2 As Xml.XmlNode In
+    For Each LocalityNode As Xml.XmlNode In
      mLocalitiesXML.SelectSingleNode("Localities").SelectNodes("Locality")
-      Localities.Add(Integer.Parse(GetAttributValue(node2, "ID", "")),
-      GetAttributValue(node2, "Description", ""))
+      Localities.Add(Integer.Parse(GetAttributValue(LocalityNode, "ID", "")),
+      GetAttributValue(LocalityNode, "Description", ""))
     Next
   End Sub
 

@@ -441,8 +441,8 @@ Partial Public Class clsCCVDB
         Dim res As New List(Of String)
         ' mLocalitiesXML must contain a "Localities" element; otherwise SelectSingleNode returns
         ' Nothing and this line throws. A Locality without Description adds "".
-        For Each mNode As XmlNode In mLocalitiesXML.SelectSingleNode("Localities").SelectNodes("Locality")
-            res.Add(GetAttributValue(mNode, "Description", ""))
+        For Each LocalityNode As XmlNode In mLocalitiesXML.SelectSingleNode("Localities").SelectNodes("Locality")
+            res.Add(GetAttributValue(LocalityNode, "Description", ""))
         Next
         Return res
     End Function

@@ -293,8 +293,8 @@ Partial Public Class clsCCVDB
                 cb = New OleDbCommandBuilder(CType(da, OleDbDataAdapter))
                 da.Update(ds, TableName)
             Case ".db3"
-                Dim cb2 As SQLiteCommandBuilder
-                cb2 = New SQLiteCommandBuilder(CType(da, SQLiteDataAdapter))
+                Dim cb As SQLiteCommandBuilder
+                cb = New SQLiteCommandBuilder(CType(da, SQLiteDataAdapter))
                 da.Update(ds, TableName)
         End Select
     End Sub
