@@ -218,7 +218,7 @@ Partial Public Class clsCCVDB
     End Function
 
     ''' <summary>
-    ''' Builds one award per row, with at most one nominee taken from the Nominee column. An empty
+    ''' Builds one award per row, with the nominees taken from the Nominee column. An empty
     ''' FilterName keeps every row, and NULL Year, Won or MovieYear leave the award's defaults.
     ''' </summary>
     Private Function FillAwardCollection(ByRef AwardDataTable As DataTable, ByVal FilterName As String, ByVal FilterBirthYear As Integer) As clsCCVAwards
@@ -241,7 +241,7 @@ Partial Public Class clsCCVDB
             If Not IsDBNull(r("Won")) Then Award.HasWon = CBool(r("Won"))
             Award.MovieTitle = r("MovieTitle").ToString
             If Not IsDBNull(r("MovieYear")) Then Award.MovieYear = CInt(r("MovieYear"))
-            If r("Nominee").ToString <> "" Then Award.AddNominee(r("Nominee").ToString, False)
+            If r("Nominee").ToString <> "" Then Award.AddNominee(r("Nominee").ToString, True)
 
             If FilterName <> "" Then
                 ' The name is everything before an optional trailing " (...)". "John Smith (1950)"

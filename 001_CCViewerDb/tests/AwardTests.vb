@@ -28,6 +28,8 @@ Public Class AwardTests
         Dim byPerson = db.FindAwardsForPerson("Ann Lee", 1960)
         Assert.Equal("Best Actor", byPerson.Cast(Of clsCCVAward)().Single().Category)
         Assert.Equal(0, db.FindAwardsForPerson("Ann Lee", 1970).Count)
+        ' A nominee who shares the row with another is found by name too.
+        Assert.Equal("Best Film", db.FindAwardsForPerson("Cy Dunn", 0).Cast(Of clsCCVAward)().Single().Category)
     End Sub
 
 End Class
