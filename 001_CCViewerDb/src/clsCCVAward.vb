@@ -1,5 +1,6 @@
 ''' <summary>
-''' One row of table Awards. Several nominees are stored in the one Nominee column, joined by ", ".
+''' One row of table Awards. Several nominees are stored in the one Nominee column, joined by ", ",
+''' after the song or episode title in double quotes, if there is one.
 ''' </summary>
 Public Class clsCCVAward
 
@@ -14,15 +15,23 @@ Public Class clsCCVAward
 
   ''' <summary>
   ''' With Split the text is taken as a list of nominees separated by commas; without, as one nominee.
+  ''' With Split a leading title in double quotes, as GetNomineeString writes it, is the EpisodeNameSongTitle.
   ''' </summary>
   Public Sub AddNominee(ByVal Nominee As String, ByVal Split As Boolean)
+    Dim Title As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(Nominee, "^\s*("".*?"")\s*(,|$)")
+    If Split AndAlso Title.Success Then
+      EpisodeNameSongTitle = Title.Groups(1).Value
+      Nominee = Nominee.Substring(Title.Length)
+    End If
     For Each sNominee As String In If(Split, Nominee.Split(","c), {Nominee})
       If sNominee.Trim <> "" Then Nominees.Add(sNominee.Trim)
     Next
   End Sub
 
   Public Function GetNomineeString() As String
-    Return String.Join(", ", Nominees)
+    Dim Items As New List(Of String)(Nominees)
+    If EpisodeNameSongTitle <> "" Then Items.Insert(0, EpisodeNameSongTitle)
+    Return String.Join(", ", Items)
   End Function
 
   Public Sub AddToDB()

@@ -218,7 +218,7 @@ Partial Public Class clsCCVDB
     End Function
 
     ''' <summary>
-    ''' Builds one award per row, with the nominees taken from the Nominee column. An empty
+    ''' Builds one award per row, with the nominees and song title taken from the Nominee column. An empty
     ''' FilterName keeps every row, and NULL Year, Won or MovieYear leave the award's defaults.
     ''' </summary>
     Private Function FillAwardCollection(ByRef AwardDataTable As DataTable, ByVal FilterName As String, ByVal FilterBirthYear As Integer) As clsCCVAwards

@@ -220,12 +220,18 @@ namespace CCVPlugin.Tests
 
                 Assert.Equal(new[] {
                     "Film Prize|2001|Best Actor|Moon Road|True|Ann Lee (1960)|2000",
-                    "Film Prize|2001|Best Actor|New Film|True|Bo Park, Cy Dunn|1999" }, Rows(database));
+                    "Film Prize|2001|Best Actor|New Film|True|\"Theme\", Bo Park, Cy Dunn|1999" }, Rows(database));
 
                 Press("btSaveToFile", Session.ChooseFile(file));
                 Assert.Contains("Bo Park, Cy Dunn", File.ReadAllText(file));
                 Press("btClose");
                 Assert.DoesNotContain(editor, Application.OpenForms.Cast<Form>());
+
+                // Opened again, the song is read back under its movie, with its nominees under it.
+                session.Click("Tools\\CCVPlugin\\Awards", "Edit...");
+                editor = Application.OpenForms.OfType<CCViewerUI.frmEditAwards>().Single();
+                TreeNode theme = Session.AllNodes(Find<TreeView>("treeAwards").Nodes[0]).Single(n => (string)n.Tag == "Song");
+                Assert.Equal(new[] { "New Film", "\"Theme\"", "Bo Park", "Cy Dunn" }, new[] { theme.Parent.Text }.Concat(Session.Texts(theme.Parent.Nodes)));
             }
         }
     }
