@@ -166,7 +166,14 @@ namespace CCVPlugin.Tests
         [Fact]
         public void PageVariablesHoldTheProfilesAwardsAsJavaScript()
         {
-            using (var session = new Session(Session.AwardDatabase()))
+            string database = Session.AwardDatabase(), songs = Path.ChangeExtension(database, ".songs.xml");
+            File.WriteAllText(songs, "<Awards><Award Name=\"Song Prize\" Year=\"2002\"><Category Name=\"Best Song\">" +
+                "<Movie Name=\"Moon Road\" Year=\"2000\" Won=\"true\">\"Moon Song\", Bo Park</Movie></Category></Award></Awards>");
+            var db = new CCViewerDb.clsCCVDB();
+            db.Open(database);
+            db.ImportAward(songs);
+            db.Close();
+            using (var session = new Session(database))
             {
                 var plugin = (IDVDProfilerDataAwarePlugin)session.Plugin;
                 IDVDInfo dvd;
@@ -175,7 +182,8 @@ namespace CCVPlugin.Tests
                 Assert.Contains("function CCV_AwardEntry(", plugin.GetHTMLForDPVarsFunctionSection());
                 string data = plugin.GetHTMLForDPVarsDataSection(dvd, null);
                 Assert.Contains("Film Prize", data);
-                Assert.Contains("Ann Lee (1960)", data);
+                Assert.Contains("Ann Lee (1960)\");", data);
+                Assert.Contains("\"\\\"Moon Song\\\", Bo Park\");", data);
                 Assert.DoesNotContain("Best Score", data);
             }
         }

@@ -2000,7 +2000,7 @@ namespace CCVPlugin
 				// argument order must match the CCV_AwardEntry constructor emitted by
 				// GetHTMLForDPVarsFunctionSection.
 				javaScript += string.Format("\tCCV_Awards[{0}] = new CCV_AwardEntry(\"{1}\", {2}, \"{3}\", \"{4}\", {5}, \"{6}\");\r\n",
-					counter, ConvertJavaString(Award.AwardName), Award.AwardYear, ConvertJavaString(Award.Category), ConvertJavaString(Award.MovieTitle), ConvertBooleanToString(Award.HasWon), ConvertJavaString(string.Join(", ", Award.Nominees.ToArray())));
+					counter, ConvertJavaString(Award.AwardName), Award.AwardYear, ConvertJavaString(Award.Category), ConvertJavaString(Award.MovieTitle), ConvertBooleanToString(Award.HasWon), ConvertJavaString(Award.GetNomineeString()));
 				counter++;
 			}
 
